@@ -531,7 +531,7 @@ Public Class main
                 MsgBox("Meet image updated. ", vbInformation)
             Else
                 'ON FAIL DISPLAY POPUP AND ERROR
-                AddLog("2", "Upload meet image was not successful.")
+                AddLog("E", "Upload meet image was not successful.")
                 AddLog("E", MultipartformResult)
                 MsgBox("Error while trying to update meet image. " & vbCrLf & MultipartformResult, vbExclamation)
             End If
