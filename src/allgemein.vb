@@ -311,9 +311,9 @@ Module allgemein
                                 ' of six.
                                 Select Case main.uploadlanguage.Text
                                     Case "English"
-                                        cMeldezeiten &= "<td>" & checkText(IIf(rowRecords("m_date").ToString.Trim.Length > 0, Format(rowRecords("m_date"), "MM/dd/yyyy"), "")) & "</td>"
+                                        cMeldezeiten &= "<td>" & checkText(If(rowRecords("m_date").ToString.Trim.Length > 0, Format(rowRecords("m_date"), "MM/dd/yyyy"), "")) & "</td>"
                                     Case "German"
-                                        cMeldezeiten &= "<td>" & checkText(IIf(rowRecords("m_date").ToString.Trim.Length > 0, Format(rowRecords("m_date"), "dd.MM.yyyy"), "")) & "</td>"
+                                        cMeldezeiten &= "<td>" & checkText(If(rowRecords("m_date").ToString.Trim.Length > 0, Format(rowRecords("m_date"), "dd.MM.yyyy"), "")) & "</td>"
                                 End Select
                                 ' For relays the name is a_nname and a_vname joined by a space.
                                 ' Individual events use a_name.
