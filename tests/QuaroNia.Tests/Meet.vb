@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
@@ -23,18 +21,54 @@ Friend Module Meet
     ''' </summary>
     Public Function NewFolder() As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), "quaronia-" & Guid.NewGuid().ToString("N"))
-        Dim sample As String = Path.Combine(RepositoryFolder(), "stubs", "meet")
-        For Each source As String In Directory.GetFiles(sample, "*", SearchOption.AllDirectories)
-            Dim target As String = Path.Combine(folder, source.Substring(sample.Length + 1))
-            Directory.CreateDirectory(Path.GetDirectoryName(target))
-            File.Copy(source, target)
-        Next
+        CopyFolder(Path.Combine(RepositoryFolder(), "stubs", "meet"), folder)
         Dim program As String = AppDomain.CurrentDomain.BaseDirectory
         File.Copy(Path.Combine(program, "dataxchange.fenmeno"), Path.Combine(folder, "dataxchange.fenmeno"))
         File.Copy(Path.Combine(program, "dataxchange.remote"), Path.Combine(folder, "dataxchange.remote"))
         Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(ProviderKey).Close()
         Environment.CurrentDirectory = folder
         Return folder
+    End Function
+
+    Private Sub CopyFolder(source As String, target As String)
+        For Each file As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
+            Dim copy As String = Path.Combine(target, file.Substring(source.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(copy))
+            IO.File.Copy(file, copy)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Starts the results-server stand-in on a free loopback port, with a copy of its sample state in
+    ''' the subfolder "server", and points the settings at it with the stand-in's account.
+    ''' </summary>
+    Public Function StartServer() As ResultsServer.Server
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        CopyFolder(Path.Combine(RepositoryFolder(), "stubs", "server", "state"), "server")
+        ChangeSettings(Sub(settings)
+                           settings.<FENMENO>.<LOGIN>.<SERVER>.Value = "Alternative myResults Server"
+                           settings.<FENMENO>.<LOGIN>.<SERVER_ALTADDRESS>.Value = "http://127.0.0.1:" & port & "/exchange/"
+                           settings.<FENMENO>.<LOGIN>.<GUID>.Value = "3f2a9c1e-7b4d-4e8a-9c61-0d5e2b8f4a17"
+                           settings.<FENMENO>.<LOGIN>.<USERNAME>.Value = "4711_timing"
+                           settings.<FENMENO>.<LOGIN>.<PASSWORD>.Value = "pool-2026"
+                       End Sub)
+        Return New ResultsServer.Server(port, Path.GetFullPath("server"))
+    End Function
+
+    ''' <summary>What the server stand-in stored for the sample meet's account.</summary>
+    Public Function Stored(action As String) As XDocument
+        Return XDocument.Load(Path.Combine("server", "4711", action & ".xml"))
+    End Function
+
+    ''' <summary>Presses the sync button as a user does and returns the messages that it showed.</summary>
+    Public Function Sync(form As main, ParamArray answers As Object()) As List(Of String)
+        Using dialogs As New Dialogs(answers)
+            form.btn_start.PerformClick()
+            Return dialogs.Messages
+        End Using
     End Function
 
     Public Function Settings() As XDocument
@@ -48,8 +82,8 @@ Friend Module Meet
     End Sub
 
     ''' <summary>Shows the form's default instance, the one that allgemein reads, so that main_Load runs.</summary>
-    Public Function StartForm() As Global.QuaroNia.main
-        Dim form As Global.QuaroNia.main = Global.QuaroNia.My.MyProject.Forms.main
+    Public Function StartForm() As main
+        Dim form As main = Global.QuaroNia.My.MyProject.Forms.main
         form.Show()
         Application.DoEvents()
         Return form

@@ -19,7 +19,7 @@ Public Class StartTests
                            settings.<FENMENO>.<EXCHANGE>.<STARTLIST>.@selected = "3,1"
                            settings.<FENMENO>.<EXCHANGE>.<RESULTS>.@selected = "2"
                        End Sub)
-        Dim form As Global.QuaroNia.main = StartForm()
+        Dim form As main = StartForm()
 
         Assert.Equal({"11 (1)", "12 (2)", "13 (3)", "14 (4)"}, form.startlistevents.Items.Cast(Of ListViewItem).Select(Function(item) item.SubItems(1).Text))
         Assert.Equal({"100m Freistil weiblich", "200m Lagen männlich", "4x50m Freistil Staffel mixed", "150m Lagen weiblich"}, form.resultlistevents.Items.Cast(Of ListViewItem).Select(Function(item) item.SubItems(2).Text))
@@ -34,9 +34,9 @@ Public Class StartTests
 
     <Fact>
     Public Sub WithoutTheProviderTheAnswerNoLeavesTheFormEmpty()
-        Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree(ProviderKey)
+        Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree(ProviderKey.Replace("\", "\\"))
         Using dialogs As New Dialogs(DialogResult.No)
-            Dim form As Global.QuaroNia.main = StartForm()
+            Dim form As main = StartForm()
             Assert.StartsWith("Needed files are missing", Assert.Single(dialogs.Messages))
             Assert.True(form.Visible)
             Assert.Empty(form.startlistevents.Items)
@@ -56,7 +56,7 @@ Public Class FormTests
 
     <Fact>
     Public Sub LeavingAnInputSavesTheWholeFormAndTheNextStartRestoresIt()
-        Dim form As Global.QuaroNia.main = StartForm()
+        Dim form As main = StartForm()
         form.login_guid.Focus()
         form.login_guid.Text = "GUID-1234"
         form.login_password.Text = "secret"
@@ -78,7 +78,7 @@ Public Class FormTests
 
     <Fact>
     Public Sub EachActionEnablesOnlyTheInputsThatItUses()
-        Dim form As Global.QuaroNia.main = StartForm()
+        Dim form As main = StartForm()
         Dim enabled As Func(Of String) = Function() String.Join(",", New Control() {form.btn_imagelocation, form.btn_imageremove, form.imagelocation, form.startlistevents, form.resultlistevents}.Where(Function(input) input.Enabled).Select(Function(input) input.Name))
         form.action2.Checked = True
         Assert.Equal("btn_imagelocation,btn_imageremove,imagelocation", enabled())
@@ -104,7 +104,7 @@ Public Class FormTests
             bitmap.Save(image, Drawing.Imaging.ImageFormat.Png)
         End Using
         File.WriteAllText(Path.Combine(Folder, "notes.txt"), "no image")
-        Dim form As Global.QuaroNia.main = StartForm()
+        Dim form As main = StartForm()
         form.action2.Checked = True
 
         Using dialogs As New Dialogs(Path.Combine(Folder, "notes.txt"), DialogResult.OK, image)
@@ -125,7 +125,7 @@ Public Class FormTests
 
     <Fact>
     Public Sub DBFReader2TableReturnsTheRowsInTheOrderAsked()
-        Dim table As DataTable = Global.QuaroNia.allgemein.DBFReader2Table("protokol/meet2026/wettk1.dbf", "wettk1", "", "lauf1, bahn1")
+        Dim table As DataTable = allgemein.DBFReader2Table("protokol/meet2026/wettk1.dbf", "wettk1", "", "lauf1, bahn1")
         Assert.Equal({"1/3", "1/5", "2/4"}, table.Rows.Cast(Of DataRow).Select(Function(row) row("lauf1") & "/" & row("bahn1")))
         Assert.Equal({"Klein", "Beispiel", "Muster"}, table.Rows.Cast(Of DataRow).Select(Function(row) Trim(row("nachname"))))
     End Sub
@@ -133,7 +133,7 @@ Public Class FormTests
     <Fact>
     Public Sub DBFReader2TableLogsAMissingFileAndReturnsAnEmptyTable()
         Using dialogs As New Dialogs()
-            Dim table As DataTable = Global.QuaroNia.allgemein.DBFReader2Table("daten/missing.dbf", "missing")
+            Dim table As DataTable = allgemein.DBFReader2Table("daten/missing.dbf", "missing")
             Assert.Equal(0, table.Rows.Count)
             Assert.Contains("(missing)", Assert.Single(dialogs.Messages))
         End Using
