@@ -58,16 +58,17 @@ Namespace Global.System.Data.OleDb
             ' Field descriptors are 32 bytes each, from byte 32 up to the 0x0D terminator.
             For descriptor As Integer = 32 To headerLength - 1 Step 32
                 If bytes(descriptor) = &HD Then Exit For
+                Dim name As String = encoding.GetString(bytes, descriptor, 11).Split(ChrW(0))(0).ToLower
                 Dim fieldType As Char = ChrW(bytes(descriptor + 11))
                 Select Case fieldType
                     Case "C"c
-                        table.Columns.Add(encoding.GetString(bytes, descriptor, 11).Split(ChrW(0))(0).ToLower, GetType(String))
+                        table.Columns.Add(name, GetType(String))
                     Case "N"c, "F"c
-                        table.Columns.Add(encoding.GetString(bytes, descriptor, 11).Split(ChrW(0))(0).ToLower, GetType(Decimal))
+                        table.Columns.Add(name, GetType(Decimal))
                     Case "L"c
-                        table.Columns.Add(encoding.GetString(bytes, descriptor, 11).Split(ChrW(0))(0).ToLower, GetType(Boolean))
+                        table.Columns.Add(name, GetType(Boolean))
                     Case "D"c
-                        table.Columns.Add(encoding.GetString(bytes, descriptor, 11).Split(ChrW(0))(0).ToLower, GetType(DateTime))
+                        table.Columns.Add(name, GetType(DateTime))
                     Case Else
                         Throw New NotSupportedException("The provider stand-in does not read fields of type " & fieldType & ": " & fileName)
                 End Select

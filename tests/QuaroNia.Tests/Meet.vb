@@ -89,6 +89,13 @@ Friend Module Meet
         Return form
     End Function
 
+    Public Function NewImage(file As String) As String
+        Using bitmap As New Drawing.Bitmap(4, 4)
+            bitmap.Save(file, Drawing.Imaging.ImageFormat.Png)
+        End Using
+        Return file
+    End Function
+
     Public Function LogText() As String
         Return String.Concat(Directory.GetFiles(".", "dataxchange_*.log").Select(Function(log) File.ReadAllText(log)))
     End Function

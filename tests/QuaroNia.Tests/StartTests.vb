@@ -99,10 +99,7 @@ Public Class FormTests
 
     <Fact>
     Public Sub TheMeetImageTakesOnlyPngOrJpgAndTheRemoveButtonClearsIt()
-        Dim image As String = Path.Combine(Folder, "logo.PNG")
-        Using bitmap As New Drawing.Bitmap(4, 4)
-            bitmap.Save(image, Drawing.Imaging.ImageFormat.Png)
-        End Using
+        Dim image As String = NewImage(Path.Combine(Folder, "logo.PNG"))
         File.WriteAllText(Path.Combine(Folder, "notes.txt"), "no image")
         Dim form As main = StartForm()
         form.action2.Checked = True

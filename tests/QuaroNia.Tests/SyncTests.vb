@@ -26,10 +26,7 @@ Public Class SyncTests
 
     <Fact>
     Public Sub UpdateMeetImageAndWithNoImageRemoveIt()
-        Dim image As String = Path.Combine(Folder, "logo.png")
-        Using bitmap As New Drawing.Bitmap(4, 4)
-            bitmap.Save(image, Drawing.Imaging.ImageFormat.Png)
-        End Using
+        Dim image As String = NewImage(Path.Combine(Folder, "logo.png"))
         ChangeSettings(Sub(settings) settings.<FENMENO>.<EXCHANGE>.<IMAGE>.<IMAGELOCATION>.Value = image)
         Dim form As main = StartForm()
         form.action2.Checked = True
