@@ -44,7 +44,7 @@ Public Class Server
             Try
                 answer = Reply(context.Request, context.Response)
             Catch ex As Exception
-                answer = Text.Encoding.UTF8.GetBytes("Error: " & ex.Message)
+                answer = Plain("Error: " & ex.Message)
             End Try
             context.Response.ContentLength64 = answer.Length
             context.Response.OutputStream.Write(answer, 0, answer.Length)
@@ -83,26 +83,26 @@ Public Class Server
             Next
         End If
 
-        Dim action As String = If(fields.ContainsKey("action"), fields("action"), "")
+        Dim action As String = Field(fields, "action")
         Console.WriteLine("{0} {1} for meet {2}, user {3}, file {4}", Now.ToString("HH:mm:ss"), action, Field(fields, "meet"), Field(fields, "user"), fileName)
         Dim account As XElement = Accounts.Elements("account").FirstOrDefault(Function(known) known.@meet = Field(fields, "meet") AndAlso known.@user = Field(fields, "user"))
-        If account Is Nothing Then Return Text.Encoding.UTF8.GetBytes("Unknown account.")
-        If account.@password <> Field(fields, "pwd") Then Return Text.Encoding.UTF8.GetBytes("Wrong password.")
-        If account.@guid <> Field(fields, "guid") Then Return Text.Encoding.UTF8.GetBytes("Wrong GUID.")
+        If account Is Nothing Then Return Plain("Unknown account.")
+        If account.@password <> Field(fields, "pwd") Then Return Plain("Wrong password.")
+        If account.@guid <> Field(fields, "guid") Then Return Plain("Wrong GUID.")
         Dim folder As String = Path.Combine(StateFolder, account.@meet)
         Directory.CreateDirectory(folder)
 
         Select Case action
             Case "EVENTS", "STARTS", "RESULTS"
-                Return Text.Encoding.UTF8.GetBytes(Store(folder, action, file))
+                Return Plain(Store(folder, action, file))
             Case "IMAGE"
                 Dim extension As String = Path.GetExtension(fileName).ToLower
-                If fileName <> "dataxchange.remote" AndAlso extension <> ".png" AndAlso extension <> ".jpg" Then Return Text.Encoding.UTF8.GetBytes("The image must be a .png or .jpg file.")
+                If fileName <> "dataxchange.remote" AndAlso extension <> ".png" AndAlso extension <> ".jpg" Then Return Plain("The image must be a .png or .jpg file.")
                 For Each stored As String In Directory.GetFiles(folder, "image.*")
                     IO.File.Delete(stored)
                 Next
                 If fileName <> "dataxchange.remote" Then IO.File.WriteAllBytes(Path.Combine(folder, "image" & extension), file)
-                Return Text.Encoding.UTF8.GetBytes("OK")
+                Return Plain("OK")
             Case "EXPORTLENEX2"
                 Using zip As New MemoryStream
                     Using archive As New Compression.ZipArchive(zip, Compression.ZipArchiveMode.Create, True)
@@ -117,8 +117,12 @@ Public Class Server
                     Return zip.ToArray()
                 End Using
             Case Else
-                Return Text.Encoding.UTF8.GetBytes("Unknown action: " & action)
+                Return Plain("Unknown action: " & action)
         End Select
+    End Function
+
+    Private Shared Function Plain(answer As String) As Byte()
+        Return Text.Encoding.UTF8.GetBytes(answer)
     End Function
 
     Private Shared Function Field(fields As Dictionary(Of String, String), name As String) As String
