@@ -44,6 +44,19 @@ Public Class StartTests
             Assert.DoesNotContain("Application loaded.", LogText())
         End Using
     End Sub
+
+    <Fact>
+    Public Sub WithoutTheProviderTheAnswerYesOpensTheDownloadPageAndCloses()
+        Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree(ProviderKey.Replace("\", "\\"))
+        Using dialogs As New Dialogs(DialogResult.Yes)
+            Dim form As main = StartForm()
+            Assert.Equal(2, dialogs.Messages.Count)
+            Assert.StartsWith("Your default browser will open", dialogs.Messages(1))
+            Assert.False(form.Visible)
+            Assert.Empty(form.startlistevents.Items)
+            Assert.DoesNotContain("Application loaded.", LogText())
+        End Using
+    End Sub
 End Class
 
 Public Class FormTests
