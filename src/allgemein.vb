@@ -139,15 +139,17 @@ Module allgemein
 
         For Each rowWkfol In vWkfolDBF.Rows
             ' Session rows are numbered by a counter, not by absn. Session k takes its date and
-            ' times from the k-th wkfol row in wknr order. If wkfol has fewer rows than the
-            ' highest absn, fewer sessions are produced.
+            ' times from its first event in wknr order, or from the k-th wkfol row when no event
+            ' has absn k. If wkfol has fewer rows than the highest absn, fewer sessions are
+            ' produced.
             If nActualTestevent <= nLastTestevent Then
+                Dim rowSession As System.Data.DataRow = If(vWkfolDBF.Rows.Cast(Of System.Data.DataRow).FirstOrDefault(Function(row) row("absn") = nActualTestevent), rowWkfol)
                 rowNewReport = dtResultData.NewRow()
                 rowNewReport("absn") = CStr(nActualTestevent)
-                rowNewReport("datum") = Format(rowWkfol("datum"), "yyyy-MM-dd")
+                rowNewReport("datum") = Format(rowSession("datum"), "yyyy-MM-dd")
                 ' Seconds are appended, so a zeit value such as "09:30" is sent as "09:30:00".
-                rowNewReport("einschwimmen") = rowWkfol("zeit") & ":00"
-                rowNewReport("beginn") = rowWkfol("zeit2") & ":00"
+                rowNewReport("einschwimmen") = rowSession("zeit") & ":00"
+                rowNewReport("beginn") = rowSession("zeit2") & ":00"
                 dtResultData.Rows.Add(rowNewReport)
                 nActualTestevent += 1
             End If

@@ -27,8 +27,8 @@ Public Class RulesTests
         Dim meetStructure As XDocument = XDocument.Parse(allgemein.MeetStructureData())
         Assert.Equal({"1 1 0 0 0 W 100 FR", "2 0 0 0 0 M 200 ME", "3 0 1 1 4 X 50 FR", "4 0 0 0 0 W 150 ME"},
                      meetStructure...<event>.Select(Function(meetEvent) String.Join(" ", meetEvent.@number, meetEvent.@preliminary, meetEvent.@final, meetEvent.<relay>.Value, meetEvent.<relaycount>.Value, meetEvent.<gender>.Value, meetEvent.<length>.Value, meetEvent.<stroke>.Value)))
-        Dim session As XElement = meetStructure.Root.<session>.First()
-        Assert.Equal({"2026-06-13", "08:00:00", "09:00:00"}, {session.<date>.Value, session.<warmup>.Value, session.<daytime>.Value})
+        Assert.Equal({"2026-06-13 08:00:00 09:00:00", "2026-06-14 14:00:00 15:00:00"},
+                     meetStructure.Root.<session>.Select(Function(session) String.Join(" ", session.<date>.Value, session.<warmup>.Value, session.<daytime>.Value)))
         Assert.Equal("11", meetStructure...<event>.First().<external_number>.Value)
     End Sub
 
