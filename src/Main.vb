@@ -109,21 +109,26 @@ Public Class main
             UpdatePicture()
 
             'LOAD EVENTLISTS
-            Dim dtmain As DataTable = allgemein.DBFReader2Table("main.dbf", "main", "", "")
-            ' main.dbf must have at least one row. Its wkfol column names the folder under daten,
-            ' giving the path daten\<wkfol>\wkfol.dbf on Windows.
-            Dim dtwkfol As DataTable = allgemein.DBFReader2Table("daten" & Path.DirectorySeparatorChar & dtmain.Rows(0).Item("wkfol") & Path.DirectorySeparatorChar & "wkfol.dbf", "wkfol", "", "wknr")
-            For Each dr As DataRow In dtwkfol.Rows
-                ' New String(3) creates four elements (0 to 3). Only the first three are filled:
-                ' the hidden key, "wknr2 (wknr)", and the trimmed event name.
-                Dim lvitem As String() = New String(3) {}
-                lvitem(0) = dr.Item("wknr")
-                ' For example, wknr2 12 with wknr 5 displays as "12 (5)".
-                lvitem(1) = dr.Item("wknr2") & " (" & dr.Item("wknr") & ")"
-                lvitem(2) = Trim(dr.Item("wkname").ToString)
-                startlistevents.Items.Add(New ListViewItem(lvitem))
-                resultlistevents.Items.Add(New ListViewItem(lvitem))
-            Next
+            Try
+                Dim dtmain As DataTable = allgemein.DBFReader2Table("main.dbf", "main", "", "")
+                ' main.dbf must have at least one row. Its wkfol column names the folder under daten,
+                ' giving the path daten\<wkfol>\wkfol.dbf on Windows.
+                Dim dtwkfol As DataTable = allgemein.DBFReader2Table("daten" & Path.DirectorySeparatorChar & dtmain.Rows(0).Item("wkfol") & Path.DirectorySeparatorChar & "wkfol.dbf", "wkfol", "", "wknr")
+                For Each dr As DataRow In dtwkfol.Rows
+                    ' New String(3) creates four elements (0 to 3). Only the first three are filled:
+                    ' the hidden key, "wknr2 (wknr)", and the trimmed event name.
+                    Dim lvitem As String() = New String(3) {}
+                    lvitem(0) = dr.Item("wknr")
+                    ' For example, wknr2 12 with wknr 5 displays as "12 (5)".
+                    lvitem(1) = dr.Item("wknr2") & " (" & dr.Item("wknr") & ")"
+                    lvitem(2) = Trim(dr.Item("wkname").ToString)
+                    startlistevents.Items.Add(New ListViewItem(lvitem))
+                    resultlistevents.Items.Add(New ListViewItem(lvitem))
+                Next
+            Catch ex As DataException
+                ' DBFReader2Table has already shown which data file it could not read; the lists stay
+                ' empty.
+            End Try
 
             'SELECT EVENTS IN EVENTLISTS PER CONFIG
             Dim startlistselectedstring As String = xfile.<FENMENO>.<EXCHANGE>.<STARTLIST>.@selected
@@ -404,57 +409,118 @@ Public Class main
         Dim meet_parameter As New StringBuilder
 
 
-        ' Lengths are measured after URL encoding, so each non-ASCII character counts as several:
-        ' "ä" encodes to "%C3%A4", which is six characters. A user part longer than 15 characters
-        ' is only accepted when the GUID has at least 5 characters.
-        If meet_user2.Length = 0 Or meet_pwd2.Length = 0 Or (meet_user2.Length > 15 And meet_guid.Length < 5) Then 'CHECK USERNAME/PASSWORD/GUID
-            If meet_user2.Length = 0 Then
-                AddLog("E", "Communication with FENMENO® myResults not possible: User not correct - " & meet_user2 & ".")
-            End If
-            If meet_pwd2.Length = 0 Then
-                AddLog("E", "Communication with FENMENO® myResults not possible: Pwd not correct - " & meet_pwd2 & ".")
-            End If
-            If meet_user2.Length > 15 And meet_guid.Length < 5 Then
-                AddLog("E", "Communication with FENMENO® myResults not possible: User/GUID not correct - " & meet_user2 & "/" & meet_guid & ".")
-            End If
-            MsgBox("Starting the communication with FENMENO® myResults not possible. Please check your credentials.", vbExclamation)
-        ElseIf action1.Checked = True Then
-            If (MsgBox("Do you really want to update your meet structure? If you already uploaded startlists or results, please update them afterwards to ensure data consistency.", MsgBoxStyle.ApplicationModal + MsgBoxStyle.Question + MsgBoxStyle.YesNo)) = MsgBoxResult.Yes Then
-                'CREATE MEET STRUCTURE
-                ToolStripStatusLabel1.Text = "Creating meet structure..."
+        Try
+            ' Lengths are measured after URL encoding, so each non-ASCII character counts as several:
+            ' "ä" encodes to "%C3%A4", which is six characters. A user part longer than 15 characters
+            ' is only accepted when the GUID has at least 5 characters.
+            If meet_user2.Length = 0 Or meet_pwd2.Length = 0 Or (meet_user2.Length > 15 And meet_guid.Length < 5) Then 'CHECK USERNAME/PASSWORD/GUID
+                If meet_user2.Length = 0 Then
+                    AddLog("E", "Communication with FENMENO® myResults not possible: User not correct - " & meet_user2 & ".")
+                End If
+                If meet_pwd2.Length = 0 Then
+                    AddLog("E", "Communication with FENMENO® myResults not possible: Pwd not correct - " & meet_pwd2 & ".")
+                End If
+                If meet_user2.Length > 15 And meet_guid.Length < 5 Then
+                    AddLog("E", "Communication with FENMENO® myResults not possible: User/GUID not correct - " & meet_user2 & "/" & meet_guid & ".")
+                End If
+                MsgBox("Starting the communication with FENMENO® myResults not possible. Please check your credentials.", vbExclamation)
+            ElseIf action1.Checked = True Then
+                If (MsgBox("Do you really want to update your meet structure? If you already uploaded startlists or results, please update them afterwards to ensure data consistency.", MsgBoxStyle.ApplicationModal + MsgBoxStyle.Question + MsgBoxStyle.YesNo)) = MsgBoxResult.Yes Then
+                    'CREATE MEET STRUCTURE
+                    ToolStripStatusLabel1.Text = "Creating meet structure..."
+                    ToolStripProgressBar1.Visible = True
+                    ToolStripProgressBar1.Style = ProgressBarStyle.Marquee
+                    ' Lets the status text repaint before MeetStructureData runs on the UI thread.
+                    Application.DoEvents()
+                    Dim MeetStructure As String = MeetStructureData()
+
+                    'UPLOAD MEET STRUCTURE TO MYRESULTS
+                    ToolStripStatusLabel1.Text = "Updating meet structure on myResults..."
+                    Application.DoEvents()
+
+                    'SET MULTIPART GLOBAL VARIAVLES
+                    MultipartformVarLink = meet_baseurl_exchange
+                    MultipartformVarVersion = apiversion
+                    MultipartformVarAction = "EVENTS"
+                    MultipartformVarGUID = meet_guid
+                    MultipartformVarMeet = meet_user
+                    MultipartformVarUser = meet_user2
+                    MultipartformVarPwd = meet_pwd2
+                    MultipartformVarData = ""
+                    ' Sends the data file if one exists after the deletion at the top of this handler;
+                    ' otherwise dataxchange.remote.
+                    If File.Exists("dataxchange.data") Then
+                        MultipartformFile = "dataxchange.data"
+                    Else
+                        MultipartformFile = "dataxchange.remote"
+                    End If
+                    BackgroundWorker1.RunWorkerAsync()
+                    AddLog("I", "Updating meet structure (" & meet_baseurl_exchange & ").")
+                    ' This loop must keep pumping messages. IsBusy only turns False after the worker's
+                    ' completion has been posted back to and processed on this UI thread, so without
+                    ' DoEvents the loop would never end. The 10 ms sleep keeps the loop from running a
+                    ' core at full load. DoEvents also lets other form events run during the upload,
+                    ' such as Validated handlers that rewrite the config.
+                    While BackgroundWorker1.IsBusy = True
+                        Application.DoEvents()
+                        Threading.Thread.Sleep(10)
+                    End While
+
+
+                    'DISPLAY RESULT
+                    ToolStripProgressBar1.Visible = False
+                    ToolStripProgressBar1.Style = ProgressBarStyle.Blocks
+                    Application.DoEvents()
+                    ' Any response other than exactly "OK", including an empty one, is treated as a
+                    ' failure and shown to the user.
+                    If MultipartformResult = "OK" Then
+                        'ON SUCCESS DISPLAY POPUP
+                        AddLog("I", "Updating meet structure OK.")
+                        MsgBox("Meet structure updated. ", vbInformation)
+                    Else
+                        'ON FAIL DISPLAY POPUP AND ERROR
+                        AddLog("E", "Updating meet structure was not successful.")
+                        AddLog("E", MultipartformResult)
+                        MsgBox("Error while trying to update meet structure. " & vbCrLf & MultipartformResult, vbExclamation)
+                    End If
+                End If
+            ElseIf action2.Checked = True Then
+                'UPLOAD MEET IMAGE TO MYRESULTS
+                ToolStripStatusLabel1.Text = "Updating meet image on myResults..."
                 ToolStripProgressBar1.Visible = True
                 ToolStripProgressBar1.Style = ProgressBarStyle.Marquee
-                ' Lets the status text repaint before MeetStructureData runs on the UI thread.
-                Application.DoEvents()
-                Dim MeetStructure As String = MeetStructureData()
-
-                'UPLOAD MEET STRUCTURE TO MYRESULTS
-                ToolStripStatusLabel1.Text = "Updating meet structure on myResults..."
                 Application.DoEvents()
 
                 'SET MULTIPART GLOBAL VARIAVLES
                 MultipartformVarLink = meet_baseurl_exchange
                 MultipartformVarVersion = apiversion
-                MultipartformVarAction = "EVENTS"
+                MultipartformVarAction = "IMAGE"
                 MultipartformVarGUID = meet_guid
                 MultipartformVarMeet = meet_user
                 MultipartformVarUser = meet_user2
                 MultipartformVarPwd = meet_pwd2
-                MultipartformVarData = ""
-                ' Sends the data file if one exists after the deletion at the top of this handler;
-                ' otherwise dataxchange.remote.
-                If File.Exists("dataxchange.data") Then
-                    MultipartformFile = "dataxchange.data"
-                Else
+                ' Only the image and entry download requests carry an XML with version and token; the
+                ' other actions send empty data. dataxchange.remote is sent when no image path is set.
+                MultipartformVarData = "<?xml version='1.0'?><myResults><version>" & ApplicationVersion & "</version><token>" & ApplicationToken & "</token><type>IMAGE</type></myResults>"
+                If imagelocation.Text.Length < 1 Then
                     MultipartformFile = "dataxchange.remote"
+                Else
+                    MultipartformFile = imagelocation.Text
                 End If
+
+                AddLog("I", "MultipartformVarLink: " & MultipartformVarLink)
+                AddLog("I", "MultipartformVarVersion: " & MultipartformVarVersion)
+                AddLog("I", "MultipartformVarAction: " & MultipartformVarAction)
+                AddLog("I", "MultipartformVarGUID: " & MultipartformVarGUID)
+                AddLog("I", "MultipartformVarMeet: " & MultipartformVarMeet)
+                AddLog("I", "MultipartformVarUser: " & MultipartformVarUser)
+                ' The password is masked in the log.
+                AddLog("I", "MultipartformVarPwd: ***")
+                AddLog("I", "MultipartformVarData: " & MultipartformVarData)
+                AddLog("I", "MultipartformFile: " & MultipartformFile)
+
                 BackgroundWorker1.RunWorkerAsync()
-                AddLog("I", "Updating meet structure (" & meet_baseurl_exchange & ").")
-                ' This loop must keep pumping messages. IsBusy only turns False after the worker's
-                ' completion has been posted back to and processed on this UI thread, so without
-                ' DoEvents the loop would never end. The 10 ms sleep keeps the loop from running a
-                ' core at full load. DoEvents also lets other form events run during the upload,
-                ' such as Validated handlers that rewrite the config.
+                AddLog("I", "Uploading meet image (" & meet_baseurl_exchange & ").")
                 While BackgroundWorker1.IsBusy = True
                     Application.DoEvents()
                     Threading.Thread.Sleep(10)
@@ -465,301 +531,246 @@ Public Class main
                 ToolStripProgressBar1.Visible = False
                 ToolStripProgressBar1.Style = ProgressBarStyle.Blocks
                 Application.DoEvents()
-                ' Any response other than exactly "OK", including an empty one, is treated as a
-                ' failure and shown to the user.
                 If MultipartformResult = "OK" Then
                     'ON SUCCESS DISPLAY POPUP
-                    AddLog("I", "Updating meet structure OK.")
-                    MsgBox("Meet structure updated. ", vbInformation)
+                    AddLog("I", "Upload meet image OK.")
+                    MsgBox("Meet image updated. ", vbInformation)
                 Else
                     'ON FAIL DISPLAY POPUP AND ERROR
-                    AddLog("E", "Updating meet structure was not successful.")
+                    AddLog("E", "Upload meet image was not successful.")
                     AddLog("E", MultipartformResult)
-                    MsgBox("Error while trying to update meet structure. " & vbCrLf & MultipartformResult, vbExclamation)
+                    MsgBox("Error while trying to update meet image. " & vbCrLf & MultipartformResult, vbExclamation)
                 End If
-            End If
-        ElseIf action2.Checked = True Then
-            'UPLOAD MEET IMAGE TO MYRESULTS
-            ToolStripStatusLabel1.Text = "Updating meet image on myResults..."
-            ToolStripProgressBar1.Visible = True
-            ToolStripProgressBar1.Style = ProgressBarStyle.Marquee
-            Application.DoEvents()
+            ElseIf action3.Checked = True Then
 
-            'SET MULTIPART GLOBAL VARIAVLES
-            MultipartformVarLink = meet_baseurl_exchange
-            MultipartformVarVersion = apiversion
-            MultipartformVarAction = "IMAGE"
-            MultipartformVarGUID = meet_guid
-            MultipartformVarMeet = meet_user
-            MultipartformVarUser = meet_user2
-            MultipartformVarPwd = meet_pwd2
-            ' Only the image and entry download requests carry an XML with version and token; the
-            ' other actions send empty data. dataxchange.remote is sent when no image path is set.
-            MultipartformVarData = "<?xml version='1.0'?><myResults><version>" & ApplicationVersion & "</version><token>" & ApplicationToken & "</token><type>IMAGE</type></myResults>"
-            If imagelocation.Text.Length < 1 Then
-                MultipartformFile = "dataxchange.remote"
-            Else
-                MultipartformFile = imagelocation.Text
-            End If
-
-            AddLog("I", "MultipartformVarLink: " & MultipartformVarLink)
-            AddLog("I", "MultipartformVarVersion: " & MultipartformVarVersion)
-            AddLog("I", "MultipartformVarAction: " & MultipartformVarAction)
-            AddLog("I", "MultipartformVarGUID: " & MultipartformVarGUID)
-            AddLog("I", "MultipartformVarMeet: " & MultipartformVarMeet)
-            AddLog("I", "MultipartformVarUser: " & MultipartformVarUser)
-            ' The password is masked in the log.
-            AddLog("I", "MultipartformVarPwd: ***")
-            AddLog("I", "MultipartformVarData: " & MultipartformVarData)
-            AddLog("I", "MultipartformFile: " & MultipartformFile)
-
-            BackgroundWorker1.RunWorkerAsync()
-            AddLog("I", "Uploading meet image (" & meet_baseurl_exchange & ").")
-            While BackgroundWorker1.IsBusy = True
+                'DOWNLOAD ONLINE ENTRIES FROM MEET PORTAL
+                ToolStripStatusLabel1.Text = "Downloading meet online entries..."
                 Application.DoEvents()
-                Threading.Thread.Sleep(10)
-            End While
-
-
-            'DISPLAY RESULT
-            ToolStripProgressBar1.Visible = False
-            ToolStripProgressBar1.Style = ProgressBarStyle.Blocks
-            Application.DoEvents()
-            If MultipartformResult = "OK" Then
-                'ON SUCCESS DISPLAY POPUP
-                AddLog("I", "Upload meet image OK.")
-                MsgBox("Meet image updated. ", vbInformation)
-            Else
-                'ON FAIL DISPLAY POPUP AND ERROR
-                AddLog("E", "Upload meet image was not successful.")
-                AddLog("E", MultipartformResult)
-                MsgBox("Error while trying to update meet image. " & vbCrLf & MultipartformResult, vbExclamation)
-            End If
-        ElseIf action3.Checked = True Then
-
-            'DOWNLOAD ONLINE ENTRIES FROM MEET PORTAL
-            ToolStripStatusLabel1.Text = "Downloading meet online entries..."
-            Application.DoEvents()
-            ' Unlike the other actions, this one posts URL-encoded form data directly instead of a
-            ' multipart upload through the worker. Each pair starts with "&", so the body begins
-            ' with "&version=". The data XML is encoded too, for example "<type>" becomes
-            ' "%3Ctype%3E".
-            meet_parameter.Append("&").Append("version=" & apiversion)
-            meet_parameter.Append("&").Append("action=" & meet_action & WebUtility.UrlEncode("EXPORTLENEX2"))
-            meet_parameter.Append("&").Append("guid=" & meet_guid)
-            meet_parameter.Append("&").Append("meet=" & meet_user)
-            meet_parameter.Append("&").Append("user=" & meet_user2)
-            meet_parameter.Append("&").Append("pwd=" & meet_pwd2)
-            meet_parameter.Append("&").Append("data=" & meet_data & WebUtility.UrlEncode("<?xml version='1.0'?><myResults><version>" & ApplicationVersion & "</version><token>" & ApplicationToken & "</token><type>EXPORTLENEX2</type></myResults>"))
-            ' Runs synchronously on the UI thread, so the form does not respond until the server
-            ' answers.
-            DownloadOnlineEntries(meet_baseurl_exchange, "POST", meet_parameter.ToString)
-        ElseIf action4.Checked = True Then
-            'CREATE MEET STARTLIST
-            ToolStripStatusLabel1.Text = "Creating meet startlist..."
-            ToolStripProgressBar1.Visible = True
-            ToolStripProgressBar1.Style = ProgressBarStyle.Marquee
-            Application.DoEvents()
-            ' Uploading and removing start lists both send action STARTS with the same fields.
-            ' They differ only in the Boolean passed to MeetStartlist before the upload.
-            Dim MeetStartlist As String = allgemein.MeetStartlist(True)
-
-            'UPLOAD MEET STARTLIST TO MYRESULTS
-            ToolStripStatusLabel1.Text = "Updating meet startlist on myResults..."
-            Application.DoEvents()
-
-
-            'SET MULTIPART GLOBAL VARIAVLES
-            MultipartformVarLink = meet_baseurl_exchange
-            MultipartformVarVersion = apiversion
-            MultipartformVarAction = "STARTS"
-            MultipartformVarGUID = meet_guid
-            MultipartformVarMeet = meet_user
-            MultipartformVarUser = meet_user2
-            MultipartformVarPwd = meet_pwd2
-            MultipartformVarData = ""
-            If File.Exists("dataxchange.data") Then
-                MultipartformFile = "dataxchange.data"
-            Else
-                MultipartformFile = "dataxchange.remote"
-            End If
-            BackgroundWorker1.RunWorkerAsync()
-            AddLog("I", "Updating meet startlist (" & meet_baseurl_exchange & ").")
-            While BackgroundWorker1.IsBusy = True
+                ' Unlike the other actions, this one posts URL-encoded form data directly instead of a
+                ' multipart upload through the worker. Each pair starts with "&", so the body begins
+                ' with "&version=". The data XML is encoded too, for example "<type>" becomes
+                ' "%3Ctype%3E".
+                meet_parameter.Append("&").Append("version=" & apiversion)
+                meet_parameter.Append("&").Append("action=" & meet_action & WebUtility.UrlEncode("EXPORTLENEX2"))
+                meet_parameter.Append("&").Append("guid=" & meet_guid)
+                meet_parameter.Append("&").Append("meet=" & meet_user)
+                meet_parameter.Append("&").Append("user=" & meet_user2)
+                meet_parameter.Append("&").Append("pwd=" & meet_pwd2)
+                meet_parameter.Append("&").Append("data=" & meet_data & WebUtility.UrlEncode("<?xml version='1.0'?><myResults><version>" & ApplicationVersion & "</version><token>" & ApplicationToken & "</token><type>EXPORTLENEX2</type></myResults>"))
+                ' Runs synchronously on the UI thread, so the form does not respond until the server
+                ' answers.
+                DownloadOnlineEntries(meet_baseurl_exchange, "POST", meet_parameter.ToString)
+            ElseIf action4.Checked = True Then
+                'CREATE MEET STARTLIST
+                ToolStripStatusLabel1.Text = "Creating meet startlist..."
+                ToolStripProgressBar1.Visible = True
+                ToolStripProgressBar1.Style = ProgressBarStyle.Marquee
                 Application.DoEvents()
-                Threading.Thread.Sleep(10)
-            End While
+                ' Uploading and removing start lists both send action STARTS with the same fields.
+                ' They differ only in the Boolean passed to MeetStartlist before the upload.
+                Dim MeetStartlist As String = allgemein.MeetStartlist(True)
 
-
-            'DISPLAY RESULT
-            ToolStripProgressBar1.Visible = False
-            ToolStripProgressBar1.Style = ProgressBarStyle.Blocks
-            Application.DoEvents()
-            If MultipartformResult = "OK" Then
-                'ON SUCCESS DISPLAY POPUP
-                AddLog("I", "Updating meet startlist OK.")
-                MsgBox("Meet startlist updated. ", vbInformation)
-            Else
-                'ON FAIL DISPLAY POPUP AND ERROR
-                AddLog("E", "Updating meet startlist was not successful.")
-                AddLog("E", MultipartformResult)
-                MsgBox("Error while trying to update meet startlist. " & vbCrLf & MultipartformResult, vbExclamation)
-            End If
-            startlistevents.Focus()
-        ElseIf action4a.Checked = True Then
-            'CREATE MEET STARTLIST
-            ToolStripStatusLabel1.Text = "Removing meet startlist..."
-            ToolStripProgressBar1.Visible = True
-            ToolStripProgressBar1.Style = ProgressBarStyle.Marquee
-            Application.DoEvents()
-            Dim MeetStartlist As String = allgemein.MeetStartlist(False)
-
-            'REMOVE MEET STARTLIST TO MYRESULTS
-            ToolStripStatusLabel1.Text = "Removing meet startlist on myResults..."
-            Application.DoEvents()
-
-
-            'SET MULTIPART GLOBAL VARIAVLES
-            MultipartformVarLink = meet_baseurl_exchange
-            MultipartformVarVersion = apiversion
-            MultipartformVarAction = "STARTS"
-            MultipartformVarGUID = meet_guid
-            MultipartformVarMeet = meet_user
-            MultipartformVarUser = meet_user2
-            MultipartformVarPwd = meet_pwd2
-            MultipartformVarData = ""
-            If File.Exists("dataxchange.data") Then
-                MultipartformFile = "dataxchange.data"
-            Else
-                MultipartformFile = "dataxchange.remote"
-            End If
-            BackgroundWorker1.RunWorkerAsync()
-            AddLog("I", "Removing meet startlist (" & meet_baseurl_exchange & ").")
-            While BackgroundWorker1.IsBusy = True
+                'UPLOAD MEET STARTLIST TO MYRESULTS
+                ToolStripStatusLabel1.Text = "Updating meet startlist on myResults..."
                 Application.DoEvents()
-                Threading.Thread.Sleep(10)
-            End While
 
 
-            'DISPLAY RESULT
-            ToolStripProgressBar1.Visible = False
-            ToolStripProgressBar1.Style = ProgressBarStyle.Blocks
-            Application.DoEvents()
-            If MultipartformResult = "OK" Then
-                'ON SUCCESS DISPLAY POPUP
-                AddLog("I", "Removing meet startlist OK.")
-                MsgBox("Meet startlist removed. ", vbInformation)
-            Else
-                'ON FAIL DISPLAY POPUP AND ERROR
-                AddLog("E", "Removing meet startlist was not successful.")
-                AddLog("E", MultipartformResult)
-                MsgBox("Error while trying to remove meet startlist. " & vbCrLf & MultipartformResult, vbExclamation)
-            End If
-            startlistevents.Focus()
-        ElseIf action5.Checked = True Then
-            'CREATE MEET RESULTS
-            ToolStripStatusLabel1.Text = "Creating meet results..."
-            ToolStripProgressBar1.Visible = True
-            ToolStripProgressBar1.Style = ProgressBarStyle.Marquee
-            Application.DoEvents()
-            ' As with start lists, uploading and removing results both send action RESULTS. Only
-            ' the argument passed to MeetResults differs.
-            Dim MeetResults As String = Allgemein.MeetResults(True)
+                'SET MULTIPART GLOBAL VARIAVLES
+                MultipartformVarLink = meet_baseurl_exchange
+                MultipartformVarVersion = apiversion
+                MultipartformVarAction = "STARTS"
+                MultipartformVarGUID = meet_guid
+                MultipartformVarMeet = meet_user
+                MultipartformVarUser = meet_user2
+                MultipartformVarPwd = meet_pwd2
+                MultipartformVarData = ""
+                If File.Exists("dataxchange.data") Then
+                    MultipartformFile = "dataxchange.data"
+                Else
+                    MultipartformFile = "dataxchange.remote"
+                End If
+                BackgroundWorker1.RunWorkerAsync()
+                AddLog("I", "Updating meet startlist (" & meet_baseurl_exchange & ").")
+                While BackgroundWorker1.IsBusy = True
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(10)
+                End While
 
-            'UPLOAD MEET RESULTS TO MYRESULTS
-            ToolStripStatusLabel1.Text = "Updating meet results on myResults..."
-            Application.DoEvents()
 
-            'SET MULTIPART GLOBAL VARIAVLES
-            MultipartformVarLink = meet_baseurl_exchange
-            MultipartformVarVersion = apiversion
-            MultipartformVarAction = "RESULTS"
-            MultipartformVarGUID = meet_guid
-            MultipartformVarMeet = meet_user
-            MultipartformVarUser = meet_user2
-            MultipartformVarPwd = meet_pwd2
-            MultipartformVarData = ""
-            If File.Exists("dataxchange.data") Then
-                MultipartformFile = "dataxchange.data"
-            Else
-                MultipartformFile = "dataxchange.remote"
-            End If
-            BackgroundWorker1.RunWorkerAsync()
-            AddLog("I", "Updating meet results (" & meet_baseurl_exchange & ").")
-            While BackgroundWorker1.IsBusy = True
+                'DISPLAY RESULT
+                ToolStripProgressBar1.Visible = False
+                ToolStripProgressBar1.Style = ProgressBarStyle.Blocks
                 Application.DoEvents()
-                Threading.Thread.Sleep(10)
-            End While
-
-
-            'DISPLAY RESULT
-            ToolStripProgressBar1.Visible = False
-            ToolStripProgressBar1.Style = ProgressBarStyle.Blocks
-            Application.DoEvents()
-            If MultipartformResult = "OK" Then
-                'ON SUCCESS DISPLAY POPUP
-                AddLog("I", "Updating meet results OK.")
-                MsgBox("Meet results updated. ", vbInformation)
-            Else
-                'ON FAIL DISPLAY POPUP AND ERROR
-                AddLog("E", "Updating meet results was not successful.")
-                AddLog("E", MultipartformResult)
-                MsgBox("Error while trying to update meet results. " & vbCrLf & MultipartformResult, vbExclamation)
-            End If
-            resultlistevents.Focus()
-        ElseIf action5a.Checked = True Then
-            'CREATE MEET RESULTS
-            ToolStripStatusLabel1.Text = "Removing meet results..."
-            ToolStripProgressBar1.Visible = True
-            ToolStripProgressBar1.Style = ProgressBarStyle.Marquee
-            Application.DoEvents()
-            Dim MeetResults As String = Allgemein.MeetResults(False)
-
-            'UPLOAD MEET RESULTS TO MYRESULTS
-            ToolStripStatusLabel1.Text = "Removing meet results on myResults..."
-            Application.DoEvents()
-
-            'SET MULTIPART GLOBAL VARIAVLES
-            MultipartformVarLink = meet_baseurl_exchange
-            MultipartformVarVersion = apiversion
-            MultipartformVarAction = "RESULTS"
-            MultipartformVarGUID = meet_guid
-            MultipartformVarMeet = meet_user
-            MultipartformVarUser = meet_user2
-            MultipartformVarPwd = meet_pwd2
-            MultipartformVarData = ""
-            If File.Exists("dataxchange.data") Then
-                MultipartformFile = "dataxchange.data"
-            Else
-                MultipartformFile = "dataxchange.remote"
-            End If
-            BackgroundWorker1.RunWorkerAsync()
-            AddLog("I", "Removing meet results (" & meet_baseurl_exchange & ").")
-            While BackgroundWorker1.IsBusy = True
+                If MultipartformResult = "OK" Then
+                    'ON SUCCESS DISPLAY POPUP
+                    AddLog("I", "Updating meet startlist OK.")
+                    MsgBox("Meet startlist updated. ", vbInformation)
+                Else
+                    'ON FAIL DISPLAY POPUP AND ERROR
+                    AddLog("E", "Updating meet startlist was not successful.")
+                    AddLog("E", MultipartformResult)
+                    MsgBox("Error while trying to update meet startlist. " & vbCrLf & MultipartformResult, vbExclamation)
+                End If
+                startlistevents.Focus()
+            ElseIf action4a.Checked = True Then
+                'CREATE MEET STARTLIST
+                ToolStripStatusLabel1.Text = "Removing meet startlist..."
+                ToolStripProgressBar1.Visible = True
+                ToolStripProgressBar1.Style = ProgressBarStyle.Marquee
                 Application.DoEvents()
-                Threading.Thread.Sleep(10)
-            End While
+                Dim MeetStartlist As String = allgemein.MeetStartlist(False)
+
+                'REMOVE MEET STARTLIST TO MYRESULTS
+                ToolStripStatusLabel1.Text = "Removing meet startlist on myResults..."
+                Application.DoEvents()
 
 
-            'DISPLAY RESULT
-            ToolStripProgressBar1.Visible = False
-            ToolStripProgressBar1.Style = ProgressBarStyle.Blocks
-            Application.DoEvents()
-            If MultipartformResult = "OK" Then
-                'ON SUCCESS DISPLAY POPUP
-                AddLog("I", "Removing meet results OK.")
-                MsgBox("Meet results removed. ", vbInformation)
-            Else
-                'ON FAIL DISPLAY POPUP AND ERROR
-                AddLog("E", "Removing meet results was not successful.")
-                AddLog("E", MultipartformResult)
-                MsgBox("Error while trying to remove meet results. " & vbCrLf & MultipartformResult, vbExclamation)
+                'SET MULTIPART GLOBAL VARIAVLES
+                MultipartformVarLink = meet_baseurl_exchange
+                MultipartformVarVersion = apiversion
+                MultipartformVarAction = "STARTS"
+                MultipartformVarGUID = meet_guid
+                MultipartformVarMeet = meet_user
+                MultipartformVarUser = meet_user2
+                MultipartformVarPwd = meet_pwd2
+                MultipartformVarData = ""
+                If File.Exists("dataxchange.data") Then
+                    MultipartformFile = "dataxchange.data"
+                Else
+                    MultipartformFile = "dataxchange.remote"
+                End If
+                BackgroundWorker1.RunWorkerAsync()
+                AddLog("I", "Removing meet startlist (" & meet_baseurl_exchange & ").")
+                While BackgroundWorker1.IsBusy = True
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(10)
+                End While
+
+
+                'DISPLAY RESULT
+                ToolStripProgressBar1.Visible = False
+                ToolStripProgressBar1.Style = ProgressBarStyle.Blocks
+                Application.DoEvents()
+                If MultipartformResult = "OK" Then
+                    'ON SUCCESS DISPLAY POPUP
+                    AddLog("I", "Removing meet startlist OK.")
+                    MsgBox("Meet startlist removed. ", vbInformation)
+                Else
+                    'ON FAIL DISPLAY POPUP AND ERROR
+                    AddLog("E", "Removing meet startlist was not successful.")
+                    AddLog("E", MultipartformResult)
+                    MsgBox("Error while trying to remove meet startlist. " & vbCrLf & MultipartformResult, vbExclamation)
+                End If
+                startlistevents.Focus()
+            ElseIf action5.Checked = True Then
+                'CREATE MEET RESULTS
+                ToolStripStatusLabel1.Text = "Creating meet results..."
+                ToolStripProgressBar1.Visible = True
+                ToolStripProgressBar1.Style = ProgressBarStyle.Marquee
+                Application.DoEvents()
+                ' As with start lists, uploading and removing results both send action RESULTS. Only
+                ' the argument passed to MeetResults differs.
+                Dim MeetResults As String = Allgemein.MeetResults(True)
+
+                'UPLOAD MEET RESULTS TO MYRESULTS
+                ToolStripStatusLabel1.Text = "Updating meet results on myResults..."
+                Application.DoEvents()
+
+                'SET MULTIPART GLOBAL VARIAVLES
+                MultipartformVarLink = meet_baseurl_exchange
+                MultipartformVarVersion = apiversion
+                MultipartformVarAction = "RESULTS"
+                MultipartformVarGUID = meet_guid
+                MultipartformVarMeet = meet_user
+                MultipartformVarUser = meet_user2
+                MultipartformVarPwd = meet_pwd2
+                MultipartformVarData = ""
+                If File.Exists("dataxchange.data") Then
+                    MultipartformFile = "dataxchange.data"
+                Else
+                    MultipartformFile = "dataxchange.remote"
+                End If
+                BackgroundWorker1.RunWorkerAsync()
+                AddLog("I", "Updating meet results (" & meet_baseurl_exchange & ").")
+                While BackgroundWorker1.IsBusy = True
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(10)
+                End While
+
+
+                'DISPLAY RESULT
+                ToolStripProgressBar1.Visible = False
+                ToolStripProgressBar1.Style = ProgressBarStyle.Blocks
+                Application.DoEvents()
+                If MultipartformResult = "OK" Then
+                    'ON SUCCESS DISPLAY POPUP
+                    AddLog("I", "Updating meet results OK.")
+                    MsgBox("Meet results updated. ", vbInformation)
+                Else
+                    'ON FAIL DISPLAY POPUP AND ERROR
+                    AddLog("E", "Updating meet results was not successful.")
+                    AddLog("E", MultipartformResult)
+                    MsgBox("Error while trying to update meet results. " & vbCrLf & MultipartformResult, vbExclamation)
+                End If
+                resultlistevents.Focus()
+            ElseIf action5a.Checked = True Then
+                'CREATE MEET RESULTS
+                ToolStripStatusLabel1.Text = "Removing meet results..."
+                ToolStripProgressBar1.Visible = True
+                ToolStripProgressBar1.Style = ProgressBarStyle.Marquee
+                Application.DoEvents()
+                Dim MeetResults As String = Allgemein.MeetResults(False)
+
+                'UPLOAD MEET RESULTS TO MYRESULTS
+                ToolStripStatusLabel1.Text = "Removing meet results on myResults..."
+                Application.DoEvents()
+
+                'SET MULTIPART GLOBAL VARIAVLES
+                MultipartformVarLink = meet_baseurl_exchange
+                MultipartformVarVersion = apiversion
+                MultipartformVarAction = "RESULTS"
+                MultipartformVarGUID = meet_guid
+                MultipartformVarMeet = meet_user
+                MultipartformVarUser = meet_user2
+                MultipartformVarPwd = meet_pwd2
+                MultipartformVarData = ""
+                If File.Exists("dataxchange.data") Then
+                    MultipartformFile = "dataxchange.data"
+                Else
+                    MultipartformFile = "dataxchange.remote"
+                End If
+                BackgroundWorker1.RunWorkerAsync()
+                AddLog("I", "Removing meet results (" & meet_baseurl_exchange & ").")
+                While BackgroundWorker1.IsBusy = True
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(10)
+                End While
+
+
+                'DISPLAY RESULT
+                ToolStripProgressBar1.Visible = False
+                ToolStripProgressBar1.Style = ProgressBarStyle.Blocks
+                Application.DoEvents()
+                If MultipartformResult = "OK" Then
+                    'ON SUCCESS DISPLAY POPUP
+                    AddLog("I", "Removing meet results OK.")
+                    MsgBox("Meet results removed. ", vbInformation)
+                Else
+                    'ON FAIL DISPLAY POPUP AND ERROR
+                    AddLog("E", "Removing meet results was not successful.")
+                    AddLog("E", MultipartformResult)
+                    MsgBox("Error while trying to remove meet results. " & vbCrLf & MultipartformResult, vbExclamation)
+                End If
+                resultlistevents.Focus()
             End If
-            resultlistevents.Focus()
-        End If
+        Catch ex As DataException
+            ' DBFReader2Table has already shown which data file it could not read; nothing was
+            ' uploaded.
+            ToolStripProgressBar1.Visible = False
+        End Try
 
-        ' Reached after every branch, including failed credential checks and a declined
-        ' confirmation, so the button is always enabled again here.
+        ' Reached after every branch, including failed credential checks, a declined confirmation
+        ' and a data file that could not be read, so the button is always enabled again here.
         ToolStripStatusLabel1.Text = StatusCopyright
         btn_start.Enabled = True
 

@@ -1001,9 +1001,8 @@ Module allgemein
 
     ''' <summary>
     ''' Reads one DBF table through the Visual FoxPro OLE DB provider. DBFWhere and DBFOrder are
-    ''' appended verbatim as SQL clauses. On any failure, an E entry is logged and a modal message
-    ''' is shown. The table is then returned empty or partially loaded, and no exception reaches the
-    ''' caller.
+    ''' appended verbatim as SQL clauses. On any failure, an E entry is logged, a modal message is
+    ''' shown and a DataException is thrown, so that no caller goes on with a missing table.
     ''' </summary>
     Public Function DBFReader2Table(ByVal DBFFileName As String, ByVal DBFTableName As String, Optional ByVal DBFWhere As String = "", Optional ByVal DBFOrder As String = "") As DataTable
 
@@ -1045,6 +1044,9 @@ Module allgemein
         Catch ex As Exception
             AddLog("E", "DBF file is locked. Access not granted: " & DBFFileName & " / " & ex.ToString)
             MsgBox("FENMENO® DataXChange cannot access a needed data file (" & DBFTableName & "). Please ensure that the files are not locked. Data upload may not be complete.", vbExclamation)
+            Throw New DataException(DBFFileName, ex)
+        Finally
+            connection.Close()
         End Try
 
         Return table

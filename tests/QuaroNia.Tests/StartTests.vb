@@ -33,6 +33,18 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub WithoutMainDbfTheStartShowsTheMessageAndEmptyLists()
+        File.Delete("main.dbf")
+        Using dialogs As New Dialogs()
+            Dim form As main = StartForm()
+            Assert.Contains("(main)", Assert.Single(dialogs.Messages))
+            Assert.True(form.Visible)
+            Assert.Empty(form.startlistevents.Items)
+        End Using
+        Assert.Contains("Information - Application loaded.", LogText())
+    End Sub
+
+    <Fact>
     Public Sub WithoutTheProviderTheAnswerNoLeavesTheFormEmpty()
         Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree(ProviderKey.Replace("\", "\\"))
         Using dialogs As New Dialogs(DialogResult.No)
@@ -141,10 +153,9 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub DBFReader2TableLogsAMissingFileAndReturnsAnEmptyTable()
+    Public Sub DBFReader2TableLogsAndThrowsOnAMissingFile()
         Using dialogs As New Dialogs()
-            Dim table As DataTable = allgemein.DBFReader2Table("daten/missing.dbf", "missing")
-            Assert.Equal(0, table.Rows.Count)
+            Assert.Throws(Of DataException)(Function() allgemein.DBFReader2Table("daten/missing.dbf", "missing"))
             Assert.Contains("(missing)", Assert.Single(dialogs.Messages))
         End Using
         Assert.Contains("ERROR - DBF file is locked. Access not granted: daten/missing.dbf", LogText())

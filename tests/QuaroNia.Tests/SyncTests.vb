@@ -82,6 +82,12 @@ Public Class SyncTests
         Dim results As XDocument = Stored("RESULTS")
         Assert.Equal("3", results.Root.<event>.Single().@number)
         Assert.Equal("1. Team", results...<relayname>.Single().Value)
+
+        File.Delete("protokol/meet2026/presse.dbf")
+        form.resultlistevents.Items.Cast(Of ListViewItem).ToList().ForEach(Sub(item) item.Selected = True)
+        Assert.Contains("(presse)", Assert.Single(Sync(form)))
+        Assert.Equal(results.ToString(), Stored("RESULTS").ToString())
+        Assert.True(form.btn_start.Enabled)
     End Sub
 
     <Fact>
