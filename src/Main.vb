@@ -33,8 +33,8 @@ Public Class main
     Public Shared MultipartformVarData As String = ""
     Public Shared MultipartformFile As String = ""
     ''' <summary>
-    ''' The worker thread writes the server's response text here, and the UI thread reads it once
-    ''' IsBusy is False. Only the exact text "OK" counts as success.
+    ''' The worker thread clears it, then writes the server's response text here, and the UI thread
+    ''' reads it once IsBusy is False. Only the exact text "OK" counts as success.
     ''' </summary>
     Public Shared MultipartformResult As String = ""
 
@@ -909,6 +909,7 @@ Public Class main
     ''' btn_start_Click; data arrives as raw XML.
     ''' </summary>
     Private Sub BackgroundWorker1_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
+        MultipartformResult = ""
         Dim mps As New MultipartForm.MultipartForm("")
 
         'DEFINE MULTIPART STRINGS
