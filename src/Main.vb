@@ -850,19 +850,26 @@ Public Class main
                     Dim totalRead As Integer = 0  ' Total bytes we have received
                     ' FileMode.Create overwrites an existing file of the same name.
                     Dim z As New FileStream(SaveFileDialog1.FileName.ToString, FileMode.Create) 'open filestream
-                    Do
-                        ' Reads up to 4096 bytes per pass and writes only the count actually read;
-                        ' a Read returning 0 marks the end. A 10000-byte response might arrive as
-                        ' 4096, 4096 and 1808 bytes.
-                        Dim data1(0 To 4095) As Byte  ' Create a Byte array to read into
-                        lr = WebResp.GetResponseStream().Read(data1, 0, 4096)  ' Get the chunk
-                        totalRead += lr  ' Increment the total received
-                        If lr = 0 Then Exit Do  ' Exit - number of bytes read is 0 - so we received it all
-                        z.Write(data1, 0, lr)  ' Write the chunk to the filestream
-                    Loop While 1 = 1
-
-                    WebResp.GetResponseStream().Close() 'close data stream
-                    z.Close() 'close filestream
+                    Try
+                        Do
+                            ' Reads up to 4096 bytes per pass and writes only the count actually read;
+                            ' a Read returning 0 marks the end. A 10000-byte response might arrive as
+                            ' 4096, 4096 and 1808 bytes.
+                            Dim data1(0 To 4095) As Byte  ' Create a Byte array to read into
+                            lr = WebResp.GetResponseStream().Read(data1, 0, 4096)  ' Get the chunk
+                            totalRead += lr  ' Increment the total received
+                            If lr = 0 Then Exit Do  ' Exit - number of bytes read is 0 - so we received it all
+                            z.Write(data1, 0, lr)  ' Write the chunk to the filestream
+                        Loop While 1 = 1
+                    Catch ex As IOException
+                        ' A broken connection or a failed disk write ends the download with an error.
+                        AddLog("E", "Downloading online entries was not successful.")
+                        MsgBox("Error while trying to download online entries. " & vbCrLf & ex.Message, vbExclamation)
+                        Exit Function
+                    Finally
+                        WebResp.GetResponseStream().Close() 'close data stream
+                        z.Close() 'close filestream
+                    End Try
 
                     MsgBox("Online entries downloaded to " & SaveFileDialog1.FileName.ToString, vbInformation)
                 End If
@@ -892,14 +899,16 @@ Public Class main
 
     ''' <summary>
     ''' An empty or missing path clears the preview instead of throwing. Image.FromFile keeps the
-    ''' file open while the image is in use.
+    ''' file open while the image is in use, so the previous image is disposed once replaced.
     ''' </summary>
     Function UpdatePicture()
+        Dim previousImage As Image = PictureBox1.Image
         If File.Exists(imagelocation.Text) Then
             PictureBox1.Image = Image.FromFile(imagelocation.Text)
         Else
             PictureBox1.Image = Nothing
         End If
+        If previousImage IsNot Nothing Then previousImage.Dispose()
     End Function
 
 
