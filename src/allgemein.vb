@@ -65,17 +65,18 @@ Module allgemein
         Dim vWkfolDBF As System.Data.DataTable
         Dim vRecordsDBF As System.Data.DataTable
         Dim vRecordTypesDBF As System.Data.DataTable
-        Dim dtResultData As System.Data.DataTable
-        Dim nLastTestevent, nLastEvent As Integer
+        Dim dtSessions As System.Data.DataTable
+        Dim nLastSession, nTypeNumber As Integer
         Dim nLastTypeNumber As Integer
-        Dim xdXMLTechnikDoc As System.Xml.Linq.XDocument
+        Dim xdXMLReportDoc As System.Xml.Linq.XDocument
         Dim rowWkfol As System.Data.DataRow
+        Dim rowSession As System.Data.DataRow
         Dim rowKampf As System.Data.DataRow
         Dim rowRecords As System.Data.DataRow
-        Dim rowNewReport As System.Data.DataRow
+        Dim rowNewSession As System.Data.DataRow
 
         Dim xeXMLSessionRow As System.Xml.Linq.XElement
-        Dim xeXMLTech As System.Xml.Linq.XElement
+        Dim xeXMLEvent As System.Xml.Linq.XElement
         Dim xeXMLStructure As System.Xml.Linq.XElement
 
         Dim rowAltersklasse As System.Data.DataRow
@@ -90,16 +91,15 @@ Module allgemein
         Dim nsType As System.Xml.Linq.XName = ns + "type"
 
 
-        Dim cDistanz, cDisziplin, cGeschl, cSortnr, cRecordDistanz, cRecordDisziplin, cCourse As String
-        Dim cExternSortnr As String
-        Dim cQuery, cMeldezeiten As String
-        Dim nMaxSortnr, nCountSessions, nZeitenZahl As Integer
+        Dim cDistanz, cDisziplin, cGeschl, cRecordGeschl, cRecordDistanz, cRecordDisziplin, cCourse As String
+        Dim cRecordRelay As String
+        Dim cQuery, cRecordTable As String
 
         Dim cBezeichnung As String
 
 
-        xdXMLTechnikDoc = New System.Xml.Linq.XDocument(New System.Xml.Linq.XDeclaration("1.0", "UTF-16", Nothing), Nothing)
-        xdXMLTechnikDoc.Add(New System.Xml.Linq.XElement(nsRoot,
+        xdXMLReportDoc = New System.Xml.Linq.XDocument(New System.Xml.Linq.XDeclaration("1.0", "UTF-16", Nothing), Nothing)
+        xdXMLReportDoc.Add(New System.Xml.Linq.XElement(nsRoot,
                             New System.Xml.Linq.XElement(nsVersion, ""),
                             New System.Xml.Linq.XElement(nsToken, ""),
                             New System.Xml.Linq.XElement(nsType, "EVENTS")
@@ -107,8 +107,8 @@ Module allgemein
 
         ' Version and token come from the main form on every call, so each document carries the
         ' current values.
-        xdXMLTechnikDoc.Element(nsRoot).Element(nsVersion).Value = main.ApplicationVersion
-        xdXMLTechnikDoc.Element(nsRoot).Element(nsToken).Value = main.ApplicationToken
+        xdXMLReportDoc.Element(nsRoot).Element(nsVersion).Value = main.ApplicationVersion
+        xdXMLReportDoc.Element(nsRoot).Element(nsToken).Value = main.ApplicationToken
 
 
         vMainDBF = DBFReader2Table("main.dbf", "main")
@@ -117,41 +117,41 @@ Module allgemein
         vRecordsDBF = DBFReader2Table("daten" & System.IO.Path.DirectorySeparatorChar & "records.dbf", "records")
 
 
-        dtResultData = New System.Data.DataTable
-        dtResultData.Columns.Add("absn")     ' Session number
-        dtResultData.Columns.Add("datum")
-        dtResultData.Columns.Add("einschwimmen")
-        dtResultData.Columns.Add("beginn")
+        dtSessions = New System.Data.DataTable
+        dtSessions.Columns.Add("absn")     ' Session number
+        dtSessions.Columns.Add("datum")
+        dtSessions.Columns.Add("einschwimmen")
+        dtSessions.Columns.Add("beginn")
 
 
         ' Determine the highest session number
-        nLastTestevent = 0
+        nLastSession = 0
         For Each rowWkfol In vWkfolDBF.Rows
             ' Sessions 1 up to the highest absn are emitted. A session number that no event uses
             ' still gets a session element, just without event children.
-            If rowWkfol("absn") > nLastTestevent Then
-                nLastTestevent = rowWkfol("absn")
+            If rowWkfol("absn") > nLastSession Then
+                nLastSession = rowWkfol("absn")
             End If
         Next
 
-        Dim nActualTestevent As Integer
-        nActualTestevent = 1
+        Dim nActualSession As Integer
+        nActualSession = 1
 
         For Each rowWkfol In vWkfolDBF.Rows
             ' Session rows are numbered by a counter, not by absn. Session k takes its date and
             ' times from its first event in wknr order, or from the k-th wkfol row when no event
             ' has absn k. If wkfol has fewer rows than the highest absn, fewer sessions are
             ' produced.
-            If nActualTestevent <= nLastTestevent Then
-                Dim rowSession As System.Data.DataRow = If(vWkfolDBF.Rows.Cast(Of System.Data.DataRow).FirstOrDefault(Function(row) row("absn") = nActualTestevent), rowWkfol)
-                rowNewReport = dtResultData.NewRow()
-                rowNewReport("absn") = CStr(nActualTestevent)
-                rowNewReport("datum") = Format(rowSession("datum"), "yyyy-MM-dd")
+            If nActualSession <= nLastSession Then
+                Dim rowFirstEvent As System.Data.DataRow = If(vWkfolDBF.Rows.Cast(Of System.Data.DataRow).FirstOrDefault(Function(row) row("absn") = nActualSession), rowWkfol)
+                rowNewSession = dtSessions.NewRow()
+                rowNewSession("absn") = CStr(nActualSession)
+                rowNewSession("datum") = Format(rowFirstEvent("datum"), "yyyy-MM-dd")
                 ' Seconds are appended, so a zeit value such as "09:30" is sent as "09:30:00".
-                rowNewReport("einschwimmen") = rowSession("zeit") & ":00"
-                rowNewReport("beginn") = rowSession("zeit2") & ":00"
-                dtResultData.Rows.Add(rowNewReport)
-                nActualTestevent += 1
+                rowNewSession("einschwimmen") = rowFirstEvent("zeit") & ":00"
+                rowNewSession("beginn") = rowFirstEvent("zeit2") & ":00"
+                dtSessions.Rows.Add(rowNewSession)
+                nActualSession += 1
             End If
         Next
 
@@ -167,24 +167,24 @@ Module allgemein
         vRecordTypesDBF.Clear()
 
 
-        For Each rowWkfol In dtResultData.Rows
-            main.ToolStripStatusLabel1.Text = "Creating meet structure: Session " & rowWkfol("absn").ToString & "..."
+        For Each rowSession In dtSessions.Rows
+            main.ToolStripStatusLabel1.Text = "Creating meet structure: Session " & rowSession("absn").ToString & "..."
             Application.DoEvents()
 
-            xeXMLSessionRow = New System.Xml.Linq.XElement("session", New System.Xml.Linq.XAttribute("number", rowWkfol("absn")))
-            xeXMLSessionRow.Add(New System.Xml.Linq.XElement("date", New System.Xml.Linq.XCData(rowWkfol("datum").ToString)))
-            xeXMLSessionRow.Add(New System.Xml.Linq.XElement("warmup", New System.Xml.Linq.XCData(rowWkfol("einschwimmen").ToString)))
+            xeXMLSessionRow = New System.Xml.Linq.XElement("session", New System.Xml.Linq.XAttribute("number", rowSession("absn")))
+            xeXMLSessionRow.Add(New System.Xml.Linq.XElement("date", New System.Xml.Linq.XCData(rowSession("datum").ToString)))
+            xeXMLSessionRow.Add(New System.Xml.Linq.XElement("warmup", New System.Xml.Linq.XCData(rowSession("einschwimmen").ToString)))
             xeXMLSessionRow.Add(New System.Xml.Linq.XElement("officialmeeting", ""))
-            xeXMLSessionRow.Add(New System.Xml.Linq.XElement("daytime", New System.Xml.Linq.XCData(rowWkfol("beginn").ToString)))
+            xeXMLSessionRow.Add(New System.Xml.Linq.XElement("daytime", New System.Xml.Linq.XCData(rowSession("beginn").ToString)))
 
             For Each rowKampf In vWkfolDBF.Rows
-                If rowKampf("absn").ToString = rowWkfol("absn").ToString Then
+                If rowKampf("absn").ToString = rowSession("absn").ToString Then
                     Application.DoEvents()
 
                     cDistanz = "50"     ' Default length is "50"
                     cDisziplin = "FR"     ' Default stroke is "Freistil"
                     cGeschl = "W"
-                    cMeldezeiten = ""
+                    cRecordTable = ""
 
                     ' Ermitteln der Distanz
                     Select Case rowKampf("laenge")
@@ -242,20 +242,20 @@ Module allgemein
                             cGeschl = "X"
                     End Select
 
-                    cMeldezeiten &= "<table>"
+                    cRecordTable &= "<table>"
                     ' The header row is written only when ptext1 is non-blank. ptext2 to ptext6
                     ' are then emitted even if blank, which keeps six columns.
                     If rowKampf("ptext1").ToString.Trim.Length > 0 Then
-                        cMeldezeiten &= "<tr>"
-                        cMeldezeiten &= "<td>" & checkText(rowKampf("ptext1").ToString) & "</td>"
-                        cMeldezeiten &= "<td>" & checkText(rowKampf("ptext2").ToString) & "</td>"
-                        cMeldezeiten &= "<td>" & checkText(rowKampf("ptext3").ToString) & "</td>"
-                        cMeldezeiten &= "<td>" & checkText(rowKampf("ptext4").ToString) & "</td>"
-                        cMeldezeiten &= "<td>" & checkText(rowKampf("ptext5").ToString) & "</td>"
-                        cMeldezeiten &= "<td>" & checkText(rowKampf("ptext6").ToString) & "</td>"
-                        cMeldezeiten &= "</tr>"
+                        cRecordTable &= "<tr>"
+                        cRecordTable &= "<td>" & checkText(rowKampf("ptext1").ToString) & "</td>"
+                        cRecordTable &= "<td>" & checkText(rowKampf("ptext2").ToString) & "</td>"
+                        cRecordTable &= "<td>" & checkText(rowKampf("ptext3").ToString) & "</td>"
+                        cRecordTable &= "<td>" & checkText(rowKampf("ptext4").ToString) & "</td>"
+                        cRecordTable &= "<td>" & checkText(rowKampf("ptext5").ToString) & "</td>"
+                        cRecordTable &= "<td>" & checkText(rowKampf("ptext6").ToString) & "</td>"
+                        cRecordTable &= "</tr>"
                     End If
-                    cSortnr = cGeschl
+                    cRecordGeschl = cGeschl
                     ' The course is taken from the first kampf row only, so every event gets the
                     ' same one. A bahn2 of 50 gives LCM; any other value gives SCM.
                     cCourse = IIf(vKampfDBF.Rows(0)("bahn2") = 50, "LCM", "SCM")
@@ -284,14 +284,14 @@ Module allgemein
                     End Select
                     ' This is the relay key matched against the records' relay column: staffanz
                     ' for relays, "1" for individual events.
-                    cExternSortnr = IIf(rowKampf("staffel") = "true", rowKampf("staffanz"), "1")
+                    cRecordRelay = IIf(rowKampf("staffel") = "true", rowKampf("staffanz"), "1")
 
 
                     ' Record rows come out grouped by typ in ascending order, and within one typ
                     ' in records.dbf row order. A typ outside 1 to the highest value never
                     ' matches.
-                    For nLastEvent = 1 To nLastTypeNumber
-                        cQuery = "zeigen=.T. and typ=" & nLastEvent & " and geschl=""" & cSortnr & """ and course=""" & cCourse & """ and distance=""" & cRecordDistanz & """ and stroke=""" & cRecordDisziplin & """ and relay=" & cExternSortnr
+                    For nTypeNumber = 1 To nLastTypeNumber
+                        cQuery = "zeigen=.T. and typ=" & nTypeNumber & " and geschl=""" & cRecordGeschl & """ and course=""" & cCourse & """ and distance=""" & cRecordDistanz & """ and stroke=""" & cRecordDisziplin & """ and relay=" & cRecordRelay
 
 
                         For Each rowRecords In vRecordsDBF.Rows
@@ -299,50 +299,50 @@ Module allgemein
                             ' gender code (W, M or X), the course, the trimmed distance, the
                             ' record stroke code and the relay value ("1" for individual events).
                             If rowRecords("zeigen") = "True" And
-                           rowRecords("typ") = CStr(nLastEvent) And
-                           rowRecords("geschl") = cSortnr And
+                           rowRecords("typ") = CStr(nTypeNumber) And
+                           rowRecords("geschl") = cRecordGeschl And
                            rowRecords("course") = cCourse And
                            (Trim(rowRecords("distance").ToString) = cRecordDistanz) And
                            rowRecords("stroke") = cRecordDisziplin And
-                           rowRecords("relay") = cExternSortnr Then
+                           rowRecords("relay") = cRecordRelay Then
 
-                                cMeldezeiten &= "<tr>"
-                                cMeldezeiten &= "<td>" & checkText(rowRecords("bez11")) & "</td>"
+                                cRecordTable &= "<tr>"
+                                cRecordTable &= "<td>" & checkText(rowRecords("bez11")) & "</td>"
                                 ' With any uploadlanguage text other than English or German, no
                                 ' date cell is written and the record row has five cells instead
                                 ' of six.
                                 Select Case main.uploadlanguage.Text
                                     Case "English"
-                                        cMeldezeiten &= "<td>" & checkText(If(rowRecords("m_date").ToString.Trim.Length > 0, Format(rowRecords("m_date"), "MM/dd/yyyy"), "")) & "</td>"
+                                        cRecordTable &= "<td>" & checkText(If(rowRecords("m_date").ToString.Trim.Length > 0, Format(rowRecords("m_date"), "MM/dd/yyyy"), "")) & "</td>"
                                     Case "German"
-                                        cMeldezeiten &= "<td>" & checkText(If(rowRecords("m_date").ToString.Trim.Length > 0, Format(rowRecords("m_date"), "dd.MM.yyyy"), "")) & "</td>"
+                                        cRecordTable &= "<td>" & checkText(If(rowRecords("m_date").ToString.Trim.Length > 0, Format(rowRecords("m_date"), "dd.MM.yyyy"), "")) & "</td>"
                                 End Select
                                 ' For relays the name is a_nname and a_vname joined by a space.
                                 ' Individual events use a_name.
-                                cMeldezeiten &= "<td>" & checkText(IIf(rowKampf("staffel") = "true", rowRecords("a_nname") + " " + rowRecords("a_vname"), rowRecords("a_name"))) & "</td>"
-                                cMeldezeiten &= "<td>" & checkText(rowRecords("a_nation")) & "</td>"
+                                cRecordTable &= "<td>" & checkText(IIf(rowKampf("staffel") = "true", rowRecords("a_nname") + " " + rowRecords("a_vname"), rowRecords("a_name"))) & "</td>"
+                                cRecordTable &= "<td>" & checkText(rowRecords("a_nation")) & "</td>"
                                 ' Every "00h" is removed, so zero-hour times show as minutes and
                                 ' seconds only.
-                                cMeldezeiten &= "<td>" & checkText(rowRecords("time")).Replace("00h", "") & "</td>"
-                                cMeldezeiten &= "<td>" & checkText(rowRecords("m_city")) & " (" & checkText(rowRecords("m_nation")) & ")</td>"
-                                cMeldezeiten &= "</tr>"
+                                cRecordTable &= "<td>" & checkText(rowRecords("time")).Replace("00h", "") & "</td>"
+                                cRecordTable &= "<td>" & checkText(rowRecords("m_city")) & " (" & checkText(rowRecords("m_nation")) & ")</td>"
+                                cRecordTable &= "</tr>"
                             End If
 
                         Next
 
                     Next
-                    cMeldezeiten &= "</table>"
+                    cRecordTable &= "</table>"
 
                     ' "<table></table>" is 7 + 8 = 15 characters. An event with no ptext1 header
                     ' row and no matching record therefore sends an empty record element rather
                     ' than an empty table.
-                    If cMeldezeiten.Length < 16 Then
-                        cMeldezeiten = ""
+                    If cRecordTable.Length < 16 Then
+                        cRecordTable = ""
                     End If
 
                     ' With finale set, fwas 1 marks a_final, 2 marks b_final and 3 marks final.
                     ' quarterfinal, swimoff, c_final and d_final are always 0.
-                    xeXMLTech = New System.Xml.Linq.XElement("event", New System.Xml.Linq.XAttribute("number", rowKampf("wknr")),
+                    xeXMLEvent = New System.Xml.Linq.XElement("event", New System.Xml.Linq.XAttribute("number", rowKampf("wknr")),
                                                        New System.Xml.Linq.XAttribute("preliminary", IIf(rowKampf("vorlauf") = "true", "1", "0")),
                                                        New System.Xml.Linq.XAttribute("intermediate", IIf(rowKampf("zwlauf") = "true", "1", "0")),
                                                        New System.Xml.Linq.XAttribute("quarterfinal", "0"),
@@ -354,17 +354,17 @@ Module allgemein
                                                        New System.Xml.Linq.XAttribute("d_final", "0"),
                                                        New System.Xml.Linq.XAttribute("final", IIf(rowKampf("finale") = "true" And rowKampf("fwas") = "3", "1", "0"))
                                                        )
-                    xeXMLTech.Add(New System.Xml.Linq.XElement("external_number", rowKampf("wknr2")))
-                    xeXMLTech.Add(New System.Xml.Linq.XElement("relay", IIf(rowKampf("staffel") = "true", "1", "0")))
+                    xeXMLEvent.Add(New System.Xml.Linq.XElement("external_number", rowKampf("wknr2")))
+                    xeXMLEvent.Add(New System.Xml.Linq.XElement("relay", IIf(rowKampf("staffel") = "true", "1", "0")))
                     ' relaycount is staffanz for relays and "0" for individual events.
-                    xeXMLTech.Add(New System.Xml.Linq.XElement("relaycount", IIf(rowKampf("staffel") = "true", rowKampf("staffanz"), "0")))
-                    xeXMLTech.Add(New System.Xml.Linq.XElement("title", New System.Xml.Linq.XCData(Trim(rowKampf("wkname")))))
-                    xeXMLTech.Add(New System.Xml.Linq.XElement("gender", New System.Xml.Linq.XCData(cGeschl)))
-                    xeXMLTech.Add(New System.Xml.Linq.XElement("length", New System.Xml.Linq.XCData(cDistanz)))
-                    xeXMLTech.Add(New System.Xml.Linq.XElement("stroke", New System.Xml.Linq.XCData(cDisziplin)))
-                    xeXMLTech.Add(New System.Xml.Linq.XElement("limit", ""))
-                    xeXMLTech.Add(New System.Xml.Linq.XElement("intermediatecount", ""))
-                    xeXMLTech.Add(New System.Xml.Linq.XElement("record", New System.Xml.Linq.XCData(cMeldezeiten)))
+                    xeXMLEvent.Add(New System.Xml.Linq.XElement("relaycount", IIf(rowKampf("staffel") = "true", rowKampf("staffanz"), "0")))
+                    xeXMLEvent.Add(New System.Xml.Linq.XElement("title", New System.Xml.Linq.XCData(Trim(rowKampf("wkname")))))
+                    xeXMLEvent.Add(New System.Xml.Linq.XElement("gender", New System.Xml.Linq.XCData(cGeschl)))
+                    xeXMLEvent.Add(New System.Xml.Linq.XElement("length", New System.Xml.Linq.XCData(cDistanz)))
+                    xeXMLEvent.Add(New System.Xml.Linq.XElement("stroke", New System.Xml.Linq.XCData(cDisziplin)))
+                    xeXMLEvent.Add(New System.Xml.Linq.XElement("limit", ""))
+                    xeXMLEvent.Add(New System.Xml.Linq.XElement("intermediatecount", ""))
+                    xeXMLEvent.Add(New System.Xml.Linq.XElement("record", New System.Xml.Linq.XCData(cRecordTable)))
 
                     Dim vAltersklassenDBF As System.Data.DataTable
                     ' Each event has its own age-group file, ak<wknr>.dbf, in the same wkfol
@@ -527,25 +527,25 @@ Module allgemein
                         xeXMLAltersklasse.Add(New System.Xml.Linq.XElement("title", New System.Xml.Linq.XCData(cBezeichnung)))
                         xeXMLAltersklasse.Add(New System.Xml.Linq.XElement("yobmin", rowAltersklasse("von")))
                         xeXMLAltersklasse.Add(New System.Xml.Linq.XElement("yobmax", rowAltersklasse("bis")))
-                        xeXMLTech.Add(xeXMLAltersklasse)
+                        xeXMLEvent.Add(xeXMLAltersklasse)
                     Next
                     vAltersklassenDBF.Clear()
 
-                    xeXMLSessionRow.Add(xeXMLTech)
+                    xeXMLSessionRow.Add(xeXMLEvent)
 
 
                 End If
             Next
 
-            xeXMLStructure = xdXMLTechnikDoc.Elements(nsRoot)(0)
+            xeXMLStructure = xdXMLReportDoc.Elements(nsRoot)(0)
             xeXMLStructure.Add(xeXMLSessionRow)
         Next
 
 
         ' Every export overwrites dataxchange.data in the current working directory. The returned
         ' string comes from XDocument.ToString, which omits the XML declaration.
-        xdXMLTechnikDoc.Save("dataxchange.data")
-        Return xdXMLTechnikDoc.ToString
+        xdXMLReportDoc.Save("dataxchange.data")
+        Return xdXMLReportDoc.ToString
 
     End Function
 
@@ -561,7 +561,7 @@ Module allgemein
         Dim xeXMLStructure As System.Xml.Linq.XElement
         Dim xeXMLClub As System.Xml.Linq.XElement
         Dim xeXMLParticipant As System.Xml.Linq.XElement
-        Dim xeXMLEntry As System.Xml.Linq.XElement
+        Dim xeXMLStart As System.Xml.Linq.XElement
         Dim rowResultmain As System.Data.DataRow
         Dim rowClub As System.Data.DataRow
         Dim xdXMLReportDoc As System.Xml.Linq.XDocument
@@ -620,7 +620,7 @@ Module allgemein
                             For Each rowResultmain In dw.Rows
                                 Application.DoEvents()
 
-                                xeXMLEntry = New System.Xml.Linq.XElement("start",
+                                xeXMLStart = New System.Xml.Linq.XElement("start",
                                                 New System.Xml.Linq.XAttribute("heat", Trim(rowResultmain("lauf1").ToString)),
                                                 New System.Xml.Linq.XAttribute("lane", Trim(rowResultmain("bahn1").ToString)))
 
@@ -637,7 +637,7 @@ Module allgemein
                                         xeXMLClub.Add(New System.Xml.Linq.XElement("nation", New System.Xml.Linq.XCData(Trim(rowClub("land")))))
                                         xeXMLClub.Add(New System.Xml.Linq.XElement("website", New System.Xml.Linq.XCData(Trim(rowClub("internet")))))
                                         xeXMLClub.Add(New System.Xml.Linq.XElement("region", New System.Xml.Linq.XCData(Trim(rowClub("lsv")))))
-                                        xeXMLEntry.Add(xeXMLClub)
+                                        xeXMLStart.Add(xeXMLClub)
 
                                         xeXMLParticipant = New System.Xml.Linq.XElement("participant")
                                         If rowWkfol("staffel") = "True" Then
@@ -654,12 +654,12 @@ Module allgemein
                                                     xeXMLParticipant.Add(New System.Xml.Linq.XElement("relayname", New System.Xml.Linq.XCData(Trim(rowResultmain("snr")) & ". Mannschaft")))
                                             End Select
 
-                                            xeXMLParticipant.Add(New System.Xml.Linq.XElement("lastname", New System.Xml.Linq.XCData(Trim(""))))
-                                            xeXMLParticipant.Add(New System.Xml.Linq.XElement("firstname", New System.Xml.Linq.XCData(Trim(""))))
+                                            xeXMLParticipant.Add(New System.Xml.Linq.XElement("lastname", New System.Xml.Linq.XCData("")))
+                                            xeXMLParticipant.Add(New System.Xml.Linq.XElement("firstname", New System.Xml.Linq.XCData("")))
                                             ' Relays have no single swimmer, so the names stay
                                             ' empty and the birthdate is the fixed placeholder
                                             ' 0000-01-01.
-                                            xeXMLParticipant.Add(New System.Xml.Linq.XElement("birthdate", New System.Xml.Linq.XCData(Trim("0000-01-01"))))
+                                            xeXMLParticipant.Add(New System.Xml.Linq.XElement("birthdate", New System.Xml.Linq.XCData("0000-01-01")))
                                             xeXMLParticipant.Add(New System.Xml.Linq.XElement("gender", New System.Xml.Linq.XCData(Trim(rowResultmain("geschl")))))
                                             xeXMLParticipant.Add(New System.Xml.Linq.XElement("nation", ""))
                                             xeXMLParticipant.Add(New System.Xml.Linq.XElement("imglink", ""))
@@ -676,7 +676,7 @@ Module allgemein
                                             xeXMLParticipant.Add(New System.Xml.Linq.XElement("nation", ""))
                                             xeXMLParticipant.Add(New System.Xml.Linq.XElement("imglink", ""))
                                         End If
-                                        xeXMLEntry.Add(xeXMLParticipant)
+                                        xeXMLStart.Add(xeXMLParticipant)
 
 
                                         xeXMLZeitmeldung = New System.Xml.Linq.XElement("entry")
@@ -689,11 +689,11 @@ Module allgemein
                                         ' parsed, e.g. "xx00h01:02.34" gives "00h01:02.34".
                                         ' Time2ms trims the padding off again.
                                         xeXMLZeitmeldung.Add(New System.Xml.Linq.XElement("swimtime", Time2ms((rowResultmain("mzeit").ToString & Space(11)).Substring(2, 11))))
-                                        xeXMLEntry.Add(xeXMLZeitmeldung)
+                                        xeXMLStart.Add(xeXMLZeitmeldung)
 
                                     End If
                                 Next
-                                xeXMLEvent.Add(xeXMLEntry)
+                                xeXMLEvent.Add(xeXMLStart)
                             Next
 
                             xeXMLStructure = xdXMLReportDoc.Elements(nsRoot)(0)
@@ -723,7 +723,8 @@ Module allgemein
         Dim xeXMLClub As System.Xml.Linq.XElement
         Dim xeXMLParticipant As System.Xml.Linq.XElement
         Dim xeXMLResult As System.Xml.Linq.XElement
-        Dim cDetail, cMerker, cZwzeiten, cVereinsrekord, cDetailsText As String
+        Dim xeXMLInnerResult As System.Xml.Linq.XElement
+        Dim cDetail, cMerker, cZwzeiten, cDetailsText As String
         Dim xdXMLReportDoc As System.Xml.Linq.XDocument
 
         Dim ns As System.Xml.Linq.XNamespace = ""
@@ -802,9 +803,9 @@ Module allgemein
                                             xeXMLParticipant.Add(New System.Xml.Linq.XElement("relayname", New System.Xml.Linq.XCData(Trim(rowResultmain("abmel_snr")) & ". Mannschaft")))
                                     End Select
 
-                                    xeXMLParticipant.Add(New System.Xml.Linq.XElement("lastname", New System.Xml.Linq.XCData(Trim(""))))
-                                    xeXMLParticipant.Add(New System.Xml.Linq.XElement("firstname", New System.Xml.Linq.XCData(Trim(""))))
-                                    xeXMLParticipant.Add(New System.Xml.Linq.XElement("birthdate", New System.Xml.Linq.XCData(Trim("0000-01-01"))))
+                                    xeXMLParticipant.Add(New System.Xml.Linq.XElement("lastname", New System.Xml.Linq.XCData("")))
+                                    xeXMLParticipant.Add(New System.Xml.Linq.XElement("firstname", New System.Xml.Linq.XCData("")))
+                                    xeXMLParticipant.Add(New System.Xml.Linq.XElement("birthdate", New System.Xml.Linq.XCData("0000-01-01")))
                                     xeXMLParticipant.Add(New System.Xml.Linq.XElement("gender", New System.Xml.Linq.XCData(Trim(rowResultmain("geschl")))))
                                     xeXMLParticipant.Add(New System.Xml.Linq.XElement("nation", ""))
                                     xeXMLParticipant.Add(New System.Xml.Linq.XElement("imglink", ""))
@@ -824,27 +825,25 @@ Module allgemein
 
                                 ' The inner result element holds placing and times and is nested
                                 ' inside the outer result element.
-                                xeXMLParticipant = New System.Xml.Linq.XElement("result")
-                                xeXMLParticipant.Add(New System.Xml.Linq.XElement("ageclass", New System.Xml.Linq.XCData(Trim(rowResultmain("ak").ToString))))
-
-                                cVereinsrekord = "-1"
+                                xeXMLInnerResult = New System.Xml.Linq.XElement("result")
+                                xeXMLInnerResult.Add(New System.Xml.Linq.XElement("ageclass", New System.Xml.Linq.XCData(Trim(rowResultmain("ak").ToString))))
 
                                 ' The flags are checked in a fixed order and the first one set
                                 ' wins: disqu 999999, nas 999998, ow 999997, ag 999996. A negative
                                 ' platz is sent as 999000.
                                 If rowResultmain("disqu").ToString = "True" Then
-                                    xeXMLParticipant.Add(New System.Xml.Linq.XElement("place", "999999"))
+                                    xeXMLInnerResult.Add(New System.Xml.Linq.XElement("place", "999999"))
                                 ElseIf rowResultmain("nas").ToString = "True" Then
-                                    xeXMLParticipant.Add(New System.Xml.Linq.XElement("place", "999998"))
+                                    xeXMLInnerResult.Add(New System.Xml.Linq.XElement("place", "999998"))
                                 ElseIf rowResultmain("ow").ToString = "True" Then
-                                    xeXMLParticipant.Add(New System.Xml.Linq.XElement("place", "999997"))
+                                    xeXMLInnerResult.Add(New System.Xml.Linq.XElement("place", "999997"))
                                 ElseIf rowResultmain("ag").ToString = "True" Then
-                                    xeXMLParticipant.Add(New System.Xml.Linq.XElement("place", "999996"))
+                                    xeXMLInnerResult.Add(New System.Xml.Linq.XElement("place", "999996"))
                                 Else
                                     If CInt(rowResultmain("platz").ToString) < 0 Then
-                                        xeXMLParticipant.Add(New System.Xml.Linq.XElement("place", "999000"))
+                                        xeXMLInnerResult.Add(New System.Xml.Linq.XElement("place", "999000"))
                                     Else
-                                        xeXMLParticipant.Add(New System.Xml.Linq.XElement("place", New System.Xml.Linq.XCData(rowResultmain("platz").ToString)))
+                                        xeXMLInnerResult.Add(New System.Xml.Linq.XElement("place", New System.Xml.Linq.XCData(rowResultmain("platz").ToString)))
                                     End If
                                 End If
 
@@ -892,12 +891,12 @@ Module allgemein
                                     cDetail = Trim(cZwzeiten)
                                 End If
 
-                                xeXMLParticipant.Add(New System.Xml.Linq.XElement("detail", New System.Xml.Linq.XCData(cDetail)))
-                                xeXMLParticipant.Add(New System.Xml.Linq.XElement("additional", New System.Xml.Linq.XCData(Trim(cMerker))))
+                                xeXMLInnerResult.Add(New System.Xml.Linq.XElement("detail", New System.Xml.Linq.XCData(cDetail)))
+                                xeXMLInnerResult.Add(New System.Xml.Linq.XElement("additional", New System.Xml.Linq.XCData(Trim(cMerker))))
                                 ' swimtime is in hundredths of a second, as returned by Time2ms.
-                                xeXMLParticipant.Add(New System.Xml.Linq.XElement("swimtime", New System.Xml.Linq.XCData(Time2ms(Trim(rowResultmain("endzeit").ToString)))))
-                                xeXMLParticipant.Add(New System.Xml.Linq.XElement("points", New System.Xml.Linq.XCData(Trim(rowResultmain("len").ToString))))
-                                xeXMLResult.Add(xeXMLParticipant)
+                                xeXMLInnerResult.Add(New System.Xml.Linq.XElement("swimtime", New System.Xml.Linq.XCData(Time2ms(Trim(rowResultmain("endzeit").ToString)))))
+                                xeXMLInnerResult.Add(New System.Xml.Linq.XElement("points", New System.Xml.Linq.XCData(Trim(rowResultmain("len").ToString))))
+                                xeXMLResult.Add(xeXMLInnerResult)
 
                             End If
                         Next
@@ -926,18 +925,11 @@ Module allgemein
     Function Time2ms(ByVal cTime As String) As Integer
         cTime = Trim(cTime)
         Dim nTimeValue As Integer = 0
-        Dim cStep_1, cStep_2, cStep_3 As String
         Dim nDecIndex, nCommaIndex As Integer
-
-        cStep_1 = ""
-        cStep_2 = ""
-        cStep_3 = ""
 
         ' Detect decimal point and comma separator
         nDecIndex = cTime.IndexOf(".")
         nCommaIndex = cTime.IndexOf(",")
-
-        cStep_1 = cTime & " (" & cTime.Length & "/" & nDecIndex & "/" & nCommaIndex & ") "
 
         If cTime.Length = 3 And cTime = "00h" Then cTime = "00h00:00.00"
 
@@ -953,7 +945,6 @@ Module allgemein
                 cTime = cTime & "0"
             End If
         End If
-        cStep_2 = cTime
 
         ' Shorter inputs are left-padded up to the 11-character form, filling from the hundredths
         ' upward. For example "34" becomes "00h00:00.34" (34), and "1:02.30" becomes "00h01:02.30"
@@ -982,8 +973,6 @@ Module allgemein
             cTime = "0" & cTime
         End If
 
-        cStep_3 = cTime
-
         ' Only fixed positions are read: 0-1 hours, 3-4 minutes, 6-7 seconds and 9-10 hundredths.
         ' The separator characters are never checked, so "." and "," behave alike. A non-numeric
         ' character in a read position makes CDbl throw.
@@ -1007,11 +996,11 @@ Module allgemein
     Public Function DBFReader2Table(ByVal DBFFileName As String, ByVal DBFTableName As String, Optional ByVal DBFWhere As String = "", Optional ByVal DBFOrder As String = "") As DataTable
 
         ' Build the connection string
-        Dim queryString As String = "Provider=vfpoledb;Data Source=" & DBFFileName & ";Collating Sequence=MACHINE; CODEPAGE=1252;"
+        Dim connectionString As String = "Provider=vfpoledb;Data Source=" & DBFFileName & ";Collating Sequence=MACHINE; CODEPAGE=1252;"
         Dim SQLQuery As String
 
         ' Create a connection object.
-        Dim connection As New System.Data.OleDb.OleDbConnection(queryString)
+        Dim connection As New System.Data.OleDb.OleDbConnection(connectionString)
 
         ' Create a data table to add the data
         Dim table As New DataTable()
