@@ -95,13 +95,13 @@ Public Class main
             ' ACTION holds 1 to 5 and checks the matching radio button. Checking it raises
             ' CheckedChanged, which sets the enabled state of the image controls and the event
             ' lists.
-            action1.Checked = IIf(xfile.<FENMENO>.<EXCHANGE>.<ACTION>.Value = 1, True, False)
-            action2.Checked = IIf(xfile.<FENMENO>.<EXCHANGE>.<ACTION>.Value = 2, True, False)
+            action1.Checked = xfile.<FENMENO>.<EXCHANGE>.<ACTION>.Value = 1
+            action2.Checked = xfile.<FENMENO>.<EXCHANGE>.<ACTION>.Value = 2
             imagelocation.Text = xfile.<FENMENO>.<EXCHANGE>.<IMAGE>.<IMAGELOCATION>.Value
-            action3.Checked = IIf(xfile.<FENMENO>.<EXCHANGE>.<ACTION>.Value = 3, True, False)
+            action3.Checked = xfile.<FENMENO>.<EXCHANGE>.<ACTION>.Value = 3
             LastDownloadSavePath = xfile.<FENMENO>.<EXCHANGE>.<ONLINEENTRIES>.<LASTDOWNLOADSAVEPATH>.Value
-            action4.Checked = IIf(xfile.<FENMENO>.<EXCHANGE>.<ACTION>.Value = 4, True, False)
-            action5.Checked = IIf(xfile.<FENMENO>.<EXCHANGE>.<ACTION>.Value = 5, True, False)
+            action4.Checked = xfile.<FENMENO>.<EXCHANGE>.<ACTION>.Value = 4
+            action5.Checked = xfile.<FENMENO>.<EXCHANGE>.<ACTION>.Value = 5
 
             uploadlanguage.Text = xfile.<FENMENO>.<EXCHANGE>.<UPLOADLANGUAGE>.Value
 
@@ -350,8 +350,8 @@ Public Class main
         OpenFileDialog1.Filter = "All images|*.png;*.jpg|PNG images|*.png|JPEG images|*.jpg"
         Dim DR As DialogResult = OpenFileDialog1.ShowDialog()
         If DR = DialogResult.OK Then
-            If Path.GetExtension(OpenFileDialog1.FileName.ToString).ToUpper = ".PNG" Or Path.GetExtension(OpenFileDialog1.FileName.ToString).ToUpper = ".JPG" Then
-                imagelocation.Text = OpenFileDialog1.FileName.ToString
+            If Path.GetExtension(OpenFileDialog1.FileName).ToUpper = ".PNG" Or Path.GetExtension(OpenFileDialog1.FileName).ToUpper = ".JPG" Then
+                imagelocation.Text = OpenFileDialog1.FileName
                 UpdatePicture()
             Else
                 MsgBox("Only .png or .jpg files can be selected.", vbExclamation)
@@ -380,8 +380,6 @@ Public Class main
 
         Dim apiversion As String = WebUtility.UrlEncode(ApplicationVersion)
 
-        Dim meet_action As String = ""
-
         Dim meet_guid As String = WebUtility.UrlEncode(login_guid.Text)
         Dim meet_user As String
 
@@ -404,7 +402,6 @@ Public Class main
 
         Dim meet_user2 As String = WebUtility.UrlEncode(userstring1)
         Dim meet_pwd2 As String = WebUtility.UrlEncode(login_password.Text)
-        Dim meet_data As String = ""
 
         Dim meet_parameter As New StringBuilder
 
@@ -432,7 +429,7 @@ Public Class main
                     ToolStripProgressBar1.Style = ProgressBarStyle.Marquee
                     ' Lets the status text repaint before MeetStructureData runs on the UI thread.
                     Application.DoEvents()
-                    Dim MeetStructure As String = MeetStructureData()
+                    MeetStructureData()
 
                     'UPLOAD MEET STRUCTURE TO MYRESULTS
                     ToolStripStatusLabel1.Text = "Updating meet structure on myResults..."
@@ -551,12 +548,12 @@ Public Class main
                 ' with "&version=". The data XML is encoded too, for example "<type>" becomes
                 ' "%3Ctype%3E".
                 meet_parameter.Append("&").Append("version=" & apiversion)
-                meet_parameter.Append("&").Append("action=" & meet_action & WebUtility.UrlEncode("EXPORTLENEX2"))
+                meet_parameter.Append("&").Append("action=" & WebUtility.UrlEncode("EXPORTLENEX2"))
                 meet_parameter.Append("&").Append("guid=" & meet_guid)
                 meet_parameter.Append("&").Append("meet=" & meet_user)
                 meet_parameter.Append("&").Append("user=" & meet_user2)
                 meet_parameter.Append("&").Append("pwd=" & meet_pwd2)
-                meet_parameter.Append("&").Append("data=" & meet_data & WebUtility.UrlEncode("<?xml version='1.0'?><myResults><version>" & ApplicationVersion & "</version><token>" & ApplicationToken & "</token><type>EXPORTLENEX2</type></myResults>"))
+                meet_parameter.Append("&").Append("data=" & WebUtility.UrlEncode("<?xml version='1.0'?><myResults><version>" & ApplicationVersion & "</version><token>" & ApplicationToken & "</token><type>EXPORTLENEX2</type></myResults>"))
                 ' Runs synchronously on the UI thread, so the form does not respond until the server
                 ' answers.
                 DownloadOnlineEntries(meet_baseurl_exchange, "POST", meet_parameter.ToString)
@@ -568,7 +565,7 @@ Public Class main
                 Application.DoEvents()
                 ' Uploading and removing start lists both send action STARTS with the same fields.
                 ' They differ only in the Boolean passed to MeetStartlist before the upload.
-                Dim MeetStartlist As String = allgemein.MeetStartlist(True)
+                allgemein.MeetStartlist(True)
 
                 'UPLOAD MEET STARTLIST TO MYRESULTS
                 ToolStripStatusLabel1.Text = "Updating meet startlist on myResults..."
@@ -618,7 +615,7 @@ Public Class main
                 ToolStripProgressBar1.Visible = True
                 ToolStripProgressBar1.Style = ProgressBarStyle.Marquee
                 Application.DoEvents()
-                Dim MeetStartlist As String = allgemein.MeetStartlist(False)
+                allgemein.MeetStartlist(False)
 
                 'REMOVE MEET STARTLIST TO MYRESULTS
                 ToolStripStatusLabel1.Text = "Removing meet startlist on myResults..."
@@ -670,7 +667,7 @@ Public Class main
                 Application.DoEvents()
                 ' As with start lists, uploading and removing results both send action RESULTS. Only
                 ' the argument passed to MeetResults differs.
-                Dim MeetResults As String = Allgemein.MeetResults(True)
+                allgemein.MeetResults(True)
 
                 'UPLOAD MEET RESULTS TO MYRESULTS
                 ToolStripStatusLabel1.Text = "Updating meet results on myResults..."
@@ -719,7 +716,7 @@ Public Class main
                 ToolStripProgressBar1.Visible = True
                 ToolStripProgressBar1.Style = ProgressBarStyle.Marquee
                 Application.DoEvents()
-                Dim MeetResults As String = Allgemein.MeetResults(False)
+                allgemein.MeetResults(False)
 
                 'UPLOAD MEET RESULTS TO MYRESULTS
                 ToolStripStatusLabel1.Text = "Removing meet results on myResults..."
@@ -786,9 +783,7 @@ Public Class main
         WebReq.Method = method
 
 
-        Dim str As String = data
-        Dim enc As System.Text.Encoding = System.Text.Encoding.UTF8
-        Dim postbytes() As Byte = enc.GetBytes(str)
+        Dim postbytes() As Byte = Encoding.UTF8.GetBytes(data)
 
         WebReq.ContentType = "application/x-www-form-urlencoded"
         ' ContentLength is the byte count of the UTF-8 encoding, not the string length. It must be
@@ -824,7 +819,6 @@ Public Class main
             'CHECK IF APPLICATION/ZIP
             If WebResp.ContentType = "application/zip" Then
                 AddLog("I", "Download LENEX OK.")
-                Dim cl As Long = WebResp.ContentLength
                 SaveFileDialog1.Title = "Select where to download your LENEX online entries"
                 ' The default name carries a local timestamp in yyyyMMdd_HHmmss format and the
                 ' .lxf extension.
@@ -840,27 +834,24 @@ Public Class main
                 If dr = DialogResult.OK Then
 
                     ' The path is remembered and saved to the config before the file is written.
-                    LastDownloadSavePath = SaveFileDialog1.FileName.ToString
+                    LastDownloadSavePath = SaveFileDialog1.FileName
                     SaveConfiguration()
 
 
-                    AddLog("I", "Saving LENEX to: " & SaveFileDialog1.FileName.ToString & ".")
-                    Dim length As Long = WebResp.ContentLength ' Size of the data we are receiving
-                    Dim lr As Integer = 0 ' Number of bytes read in each receive
-                    Dim totalRead As Integer = 0  ' Total bytes we have received
+                    AddLog("I", "Saving LENEX to: " & SaveFileDialog1.FileName & ".")
+                    Dim bytesRead As Integer = 0 ' Number of bytes read in each receive
                     ' FileMode.Create overwrites an existing file of the same name.
-                    Dim z As New FileStream(SaveFileDialog1.FileName.ToString, FileMode.Create) 'open filestream
+                    Dim saveStream As New FileStream(SaveFileDialog1.FileName, FileMode.Create) 'open filestream
                     Try
                         Do
                             ' Reads up to 4096 bytes per pass and writes only the count actually read;
                             ' a Read returning 0 marks the end. A 10000-byte response might arrive as
                             ' 4096, 4096 and 1808 bytes.
-                            Dim data1(0 To 4095) As Byte  ' Create a Byte array to read into
-                            lr = WebResp.GetResponseStream().Read(data1, 0, 4096)  ' Get the chunk
-                            totalRead += lr  ' Increment the total received
-                            If lr = 0 Then Exit Do  ' Exit - number of bytes read is 0 - so we received it all
-                            z.Write(data1, 0, lr)  ' Write the chunk to the filestream
-                        Loop While 1 = 1
+                            Dim buffer(0 To 4095) As Byte  ' Create a Byte array to read into
+                            bytesRead = WebResp.GetResponseStream().Read(buffer, 0, 4096)  ' Get the chunk
+                            If bytesRead = 0 Then Exit Do  ' Exit - number of bytes read is 0 - so we received it all
+                            saveStream.Write(buffer, 0, bytesRead)  ' Write the chunk to the filestream
+                        Loop
                     Catch ex As IOException
                         ' A broken connection or a failed disk write ends the download with an error.
                         AddLog("E", "Downloading online entries was not successful.")
@@ -868,10 +859,10 @@ Public Class main
                         Exit Function
                     Finally
                         WebResp.GetResponseStream().Close() 'close data stream
-                        z.Close() 'close filestream
+                        saveStream.Close() 'close filestream
                     End Try
 
-                    MsgBox("Online entries downloaded to " & SaveFileDialog1.FileName.ToString, vbInformation)
+                    MsgBox("Online entries downloaded to " & SaveFileDialog1.FileName, vbInformation)
                 End If
             Else
                 AddLog("E", "Downloading online entries was not successful.")
@@ -931,7 +922,7 @@ Public Class main
         mps.SetField("pwd", MultipartformVarPwd)
         mps.SetField("data", MultipartformVarData)
         mps.SendFile(MultipartformFile)
-        MultipartformResult = mps.ResponseText.ToString
+        MultipartformResult = mps.ResponseText
     End Sub
 
 End Class
