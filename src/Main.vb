@@ -50,7 +50,7 @@ Public Class main
 
     Private Sub main_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         'CHECK IF MICROSOFT JET 4.0/ ODBC DRIVER/ VISUAL FOXPRO ODBC DRIVER FIELS ARE AVAILABLE
-        If Registry.ClassesRoot.OpenSubKey("TypeLib\\{50BAEECA-ED25-11D2-B97B-000000000000}") Is Nothing Then
+        If Registry.ClassesRoot.OpenSubKey("TypeLib\{50BAEECA-ED25-11D2-B97B-000000000000}") Is Nothing Then
             ' This prompt appears when the registry type library key is missing. Answering Yes
             ' opens the download page and closes the form. Answering No leaves the form open
             ' without loading the config or the event lists.

@@ -46,7 +46,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub WithoutTheProviderTheAnswerNoLeavesTheFormEmpty()
-        Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree(ProviderKey.Replace("\", "\\"))
+        Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree(ProviderKey)
         Using dialogs As New Dialogs(DialogResult.No)
             Dim form As main = StartForm()
             Assert.StartsWith("Needed files are missing", Assert.Single(dialogs.Messages))
@@ -59,7 +59,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub WithoutTheProviderTheAnswerYesOpensTheDownloadPageAndCloses()
-        Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree(ProviderKey.Replace("\", "\\"))
+        Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree(ProviderKey)
         Using dialogs As New Dialogs(DialogResult.Yes)
             Dim form As main = StartForm()
             Assert.Equal(2, dialogs.Messages.Count)
